@@ -12,8 +12,8 @@ Namespace K6fmHw0YnOjqeTfPtj
         ''' Minimum application version required; CheckVersionCompatibility fails for any older
         ''' version.
         ''' </summary>
-        Friend Shared Function GetVersion() As Datacubist.Simplebim.Developer.Core.Version
-            Return New Datacubist.Simplebim.Developer.Core.Version(8, 0, 3, 0)
+        Friend Shared Function GetVersion() As Belritro.Simplebim.Developer.Core.Version
+            Return New Belritro.Simplebim.Developer.Core.Version(8, 0, 3, 0)
         End Function
 
     End Class

@@ -11,12 +11,12 @@ Namespace Licensing
         End Function
 
         <MethodImpl(MethodImplOptions.NoInlining Or MethodImplOptions.NoOptimization)>
-        Friend Shared Function CheckVersionCompatibility(requiredVersion As Datacubist.Simplebim.Developer.Core.Version, moduleName As String, silent As Boolean) As Boolean
-            Dim applicationVersion As New Datacubist.Simplebim.Developer.Core.Version(My.Application.Info.Version)
+        Friend Shared Function CheckVersionCompatibility(requiredVersion As Belritro.Simplebim.Developer.Core.Version, moduleName As String, silent As Boolean) As Boolean
+            Dim applicationVersion As New Belritro.Simplebim.Developer.Core.Version(My.Application.Info.Version)
             If requiredVersion > applicationVersion Then
                 ' When silent is True, the failure is returned without showing a message box.
                 If Not silent Then
-                    MsgBox(String.Format("", moduleName, applicationVersion.ToString(), requiredVersion.ToString()), MsgBoxStyle.Exclamation, String.Format("", Datacubist.Simplebim.Developer.Core.Application.Name))
+                    MsgBox(String.Format("", moduleName, applicationVersion.ToString(), requiredVersion.ToString()), MsgBoxStyle.Exclamation, String.Format("", Belritro.Simplebim.Developer.Core.Application.Name))
                 End If
                 Return False
             End If

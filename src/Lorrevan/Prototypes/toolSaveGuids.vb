@@ -1,11 +1,11 @@
 Imports System.ComponentModel
 Imports System.Collections.ObjectModel
-Imports Belritro.Lorrevan.Developer.Core
-Imports Belritro.Lorrevan.Developer.Core.DataCube
-Imports Belritro.Lorrevan.Developer.Core.DataCube.Identification
-Imports Belritro.Lorrevan.Developer.Desktop.Players
-Imports Belritro.Lorrevan.Editor.Core.Common
-Imports Belritro.Lorrevan.Editor.Desktop.Common
+Imports Belritro.Simplebim.Developer.Core
+Imports Belritro.Simplebim.Developer.Core.DataCube
+Imports Belritro.Simplebim.Developer.Core.DataCube.Identification
+Imports Belritro.Simplebim.Developer.Desktop.Players
+Imports Belritro.Simplebim.Editor.Core.Common
+Imports Belritro.Simplebim.Editor.Desktop.Common
 Imports Licensing
 Imports K6fmHw0YnOjqeTfPtj
 
@@ -15,19 +15,19 @@ Public Class toolSaveGuids
   Implements IWithModuleConfiguration
   Private _configuration As ModuleConfiguration
 
-  Public ReadOnly Property [Guid] As Guid Implements Layers.ITemplateModule.Guid
+  Public ReadOnly Property [Guid] As Guid Implements Layers.ITemplateModule2.Guid
     Get
       Return New Guid(ToolGuids.SaveGuids)
     End Get
   End Property
 
-  Public ReadOnly Property Name As String Implements Layers.ITemplateModule.Name
+  Public ReadOnly Property Name As String Implements Layers.ITemplateModule2.Name
     Get
       Return "Save selected row combined Guids"
     End Get
   End Property
 
-  Public ReadOnly Property OldNames As ReadOnlyCollection(Of String) Implements Layers.ITemplateModule.OldNames
+  Public ReadOnly Property OldNames As ReadOnlyCollection(Of String) Implements Layers.ITemplateModule2.OldNames
     Get
 
       Dim list As New List(Of String)
@@ -36,19 +36,19 @@ Public Class toolSaveGuids
     End Get
   End Property
 
-  Public ReadOnly Property Description As String Implements Layers.ITemplateModule.Description
+  Public ReadOnly Property Description As String Implements Layers.ITemplateModule2.Description
     Get
       Return "Save row combined Guids"
     End Get
   End Property
 
-  Public ReadOnly Property Image As Bitmap Implements Layers.ITemplateModule.Image
+  Public ReadOnly Property Image As Bitmap Implements Layers.ITemplateModule2.Image
     Get
       Return Nothing
     End Get
   End Property
 
-  Public ReadOnly Property Enabled As Boolean Implements Layers.ITemplateModule.Enabled
+  Public ReadOnly Property Enabled As Boolean Implements Layers.ITemplateModule2.Enabled
     Get
       Dim normal As Boolean = True
       If Not LicenseChecker.IsLicenseDateValid(ReleaseInfo.GetReleaseDate(), Name, normal) Then Return False
@@ -57,13 +57,13 @@ Public Class toolSaveGuids
     End Get
   End Property
 
-  Public ReadOnly Property IsUndoable As Boolean Implements Layers.ITemplateModule.IsUndoable
+  Public ReadOnly Property IsUndoable As Boolean Implements Layers.ITemplateModule2.IsUndoable
     Get
       Return True
     End Get
   End Property
 
-  Public Sub Apply(modelView As DataModelView.ModelView) Implements Layers.ITemplateModule.Apply
+  Public Sub Apply(modelView As DataModelView.ModelView) Implements Layers.ITemplateModule2.Apply
     Dim count As Integer = 0
     Dim StringValue As String = Nothing
     Dim column As DataModel.ColumnBase = Nothing
@@ -185,19 +185,19 @@ Public Class toolSaveGuids
 
   End Sub
 
-  Public ReadOnly Property ModelChanged As Boolean Implements Layers.ITemplateModule.ModelChanged
+  Public ReadOnly Property ModelChanged As Boolean Implements Layers.ITemplateModule2.ModelChanged
     Get
       Return False
     End Get
   End Property
 
-  Public ReadOnly Property ModelViewChanged As Boolean Implements Layers.ITemplateModule.ModelViewChanged
+  Public ReadOnly Property ModelViewChanged As Boolean Implements Layers.ITemplateModule2.ModelViewChanged
     Get
       Return False
     End Get
   End Property
 
-  Public ReadOnly Property ReferenceGeometryChanged As Boolean Implements Layers.ITemplateModule.ReferenceGeometryChanged
+  Public ReadOnly Property ReferenceGeometryChanged As Boolean Implements Layers.ITemplateModule2.ReferenceGeometryChanged
     Get
       Return False
     End Get

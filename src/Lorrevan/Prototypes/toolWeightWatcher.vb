@@ -1,12 +1,12 @@
 Imports System.ComponentModel
 Imports System.Collections.ObjectModel
-Imports Belritro.Lorrevan.Developer.Core
-Imports Belritro.Lorrevan.Developer.Core.DataCube
-Imports Belritro.Lorrevan.Developer.Core.DataCube.Identification
-Imports Belritro.Lorrevan.Developer.Core.DataCube.DataModelView
-Imports Belritro.Lorrevan.Developer.Core.DataCube.DataModel
-Imports Belritro.Lorrevan.Developer.Core.DataCube.ReferenceGeometry
-Imports Belritro.Lorrevan.Developer.Core.Units
+Imports Belritro.Simplebim.Developer.Core
+Imports Belritro.Simplebim.Developer.Core.DataCube
+Imports Belritro.Simplebim.Developer.Core.DataCube.Identification
+Imports Belritro.Simplebim.Developer.Core.DataCube.DataModelView
+Imports Belritro.Simplebim.Developer.Core.DataCube.DataModel
+Imports Belritro.Simplebim.Developer.Core.DataCube.ReferenceGeometry
+Imports Belritro.Simplebim.Developer.Core.Units
 Imports Licensing
 Imports K6fmHw0YnOjqeTfPtj
 
@@ -14,37 +14,37 @@ Namespace Lorrevan.Prototypes
 Partial Public Class toolWeightWatcher
   Implements Layers.ITemplateModule2
 
-  Public ReadOnly Property [Guid] As Guid Implements Layers.ITemplateModule.Guid
+  Public ReadOnly Property [Guid] As Guid Implements Layers.ITemplateModule2.Guid
     Get
       Return New Guid(ToolGuids.WeightWatcher)
     End Get
   End Property
 
-  Public ReadOnly Property Name As String Implements Layers.ITemplateModule.Name
+  Public ReadOnly Property Name As String Implements Layers.ITemplateModule2.Name
     Get
       Return "2. Calculate Weight"
     End Get
   End Property
 
-  Public ReadOnly Property OldNames As ReadOnlyCollection(Of String) Implements Layers.ITemplateModule.OldNames
+  Public ReadOnly Property OldNames As ReadOnlyCollection(Of String) Implements Layers.ITemplateModule2.OldNames
     Get
       Return Nothing 'No old names
     End Get
   End Property
 
-  Public ReadOnly Property Description As String Implements Layers.ITemplateModule.Description
+  Public ReadOnly Property Description As String Implements Layers.ITemplateModule2.Description
     Get
       Return "Calculates and assigns Weight to Elements."
     End Get
   End Property
 
-  Public ReadOnly Property Image As Bitmap Implements Layers.ITemplateModule.Image
+  Public ReadOnly Property Image As Bitmap Implements Layers.ITemplateModule2.Image
     Get
       Return My.Resources.scale_bim_64
     End Get
   End Property
 
-  Public ReadOnly Property Enabled As Boolean Implements Layers.ITemplateModule.Enabled
+  Public ReadOnly Property Enabled As Boolean Implements Layers.ITemplateModule2.Enabled
     Get
       Dim normal As Boolean = True
 
@@ -59,13 +59,13 @@ Partial Public Class toolWeightWatcher
     End Get
   End Property
 
-  Public ReadOnly Property IsUndoable As Boolean Implements Layers.ITemplateModule.IsUndoable
+  Public ReadOnly Property IsUndoable As Boolean Implements Layers.ITemplateModule2.IsUndoable
     Get
       Return False
     End Get
   End Property
 
-  Public Sub Apply(modelView As DataModelView.ModelView) Implements Layers.ITemplateModule.Apply
+  Public Sub Apply(modelView As DataModelView.ModelView) Implements Layers.ITemplateModule2.Apply
     ' The weight identity is keyed by "bim" and this tool's Name. Changing Name changes the
     ' identity that weights are written to.
     Dim identityWeight = modelView.Model.Cube.Identities.Add("bim", Me.Name, String.Empty, IdentificationSource.UserGenerated)
@@ -94,19 +94,19 @@ Partial Public Class toolWeightWatcher
     Return length * width * height
   End Function
 
-  Public ReadOnly Property ModelChanged As Boolean Implements Layers.ITemplateModule.ModelChanged
+  Public ReadOnly Property ModelChanged As Boolean Implements Layers.ITemplateModule2.ModelChanged
     Get
       Return True
     End Get
   End Property
 
-  Public ReadOnly Property ModelViewChanged As Boolean Implements Layers.ITemplateModule.ModelViewChanged
+  Public ReadOnly Property ModelViewChanged As Boolean Implements Layers.ITemplateModule2.ModelViewChanged
     Get
       Return False
     End Get
   End Property
 
-  Public ReadOnly Property ReferenceGeometryChanged As Boolean Implements Layers.ITemplateModule.ReferenceGeometryChanged
+  Public ReadOnly Property ReferenceGeometryChanged As Boolean Implements Layers.ITemplateModule2.ReferenceGeometryChanged
     Get
       Return False
     End Get

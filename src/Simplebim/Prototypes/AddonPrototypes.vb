@@ -1,6 +1,6 @@
-Imports Simplebim.Desktop.Common
-Imports Datacubist.Simplebim.Developer.Core
-Imports Datacubist.Simplebim.Developer.Desktop
+Imports Belritro.Simplebim.Editor.Desktop.Common
+Imports Belritro.Simplebim.Developer.Core
+Imports Belritro.Simplebim.Developer.Desktop
 Imports System.Collections.ObjectModel
 Imports System.Drawing
 Imports Licensing

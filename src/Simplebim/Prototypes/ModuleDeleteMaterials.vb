@@ -16,41 +16,41 @@ Public Class toolDeleteMaterials : Implements Layers.ITemplateModule2, IWithModu
     Private _configuration As ModuleConfiguration
     Private _rowsDeleted As Integer 'Wordt bij elke Apply weer op 0 gezet.
 
-    Public ReadOnly Property Guid As Guid Implements Layers.IBasicConfiguration.Guid
+    Public ReadOnly Property Guid As Guid Implements Layers.ITemplateModule2.Guid
         Get
             Return New Guid("{BCAE7BA7-2570-4843-ACBA-66C9B555ADC2}")
         End Get
     End Property
-    Public ReadOnly Property Name As String Implements Layers.IBasicConfiguration.Name
+    Public ReadOnly Property Name As String Implements Layers.ITemplateModule2.Name
         Get
             Return "Delete empty materials and groups"
         End Get
     End Property
-    Public ReadOnly Property OldNames As System.Collections.ObjectModel.ReadOnlyCollection(Of String) Implements Layers.IBasicConfiguration.OldNames
+    Public ReadOnly Property OldNames As System.Collections.ObjectModel.ReadOnlyCollection(Of String) Implements Layers.ITemplateModule2.OldNames
         Get
             Return Nothing
         End Get
     End Property
-    Public ReadOnly Property Description As String Implements Layers.IBasicConfiguration.Description
+    Public ReadOnly Property Description As String Implements Layers.ITemplateModule2.Description
         Get
             Return "Module to delete empty materials and groups"
         End Get
     End Property
-    Public ReadOnly Property Image As Drawing.Bitmap Implements Layers.IBasicConfiguration.Image
+    Public ReadOnly Property Image As Drawing.Bitmap Implements Layers.ITemplateModule2.Image
         Get
             Return Nothing
         End Get
     End Property
-    Public ReadOnly Property Enabled As Boolean Implements Layers.IBasicConfiguration.Enabled
+    Public ReadOnly Property Enabled As Boolean Implements Layers.ITemplateModule2.Enabled
         Get
             Dim check As Boolean = True
             ' Both checks must pass. If the date check fails, the version check is not run.
-            If Not LicenseChecker.IsLicenseDateValid(BuildInfo.GetReleaseDate(), Name, check) Then Return False
-            If Not LicenseChecker.CheckVersionCompatibility(BuildInfo.GetVersion(), Name, check) Then Return False
+            If Not LicenseChecker.IsLicenseDateValid(ReleaseInfo.GetReleaseDate(), Name, check) Then Return False
+            If Not LicenseChecker.CheckVersionCompatibility(ReleaseInfo.GetVersion(), Name, check) Then Return False
             Return True
         End Get
     End Property
-    Public ReadOnly Property IsUndoable As Boolean Implements Layers.IBasicConfiguration.IsUndoable
+    Public ReadOnly Property IsUndoable As Boolean Implements Layers.ITemplateModule2.IsUndoable
         Get
             Return False
         End Get
@@ -132,40 +132,40 @@ Public Class toolGroupMerge : Implements Layers.ITemplateModule2, IWithModuleCon
 
     Private _configuration As ModuleConfiguration
 
-    Public ReadOnly Property Guid As Guid Implements Layers.IBasicConfiguration.Guid
+    Public ReadOnly Property Guid As Guid Implements Layers.ITemplateModule2.Guid
         Get
             Return New Guid("{6BA58652-78CB-4403-89A2-51F2AD571E51}")
         End Get
     End Property
-    Public ReadOnly Property Name As String Implements Layers.IBasicConfiguration.Name
+    Public ReadOnly Property Name As String Implements Layers.ITemplateModule2.Name
         Get
             Return "Merge groups"
         End Get
     End Property
-    Public ReadOnly Property OldNames As System.Collections.ObjectModel.ReadOnlyCollection(Of String) Implements Layers.IBasicConfiguration.OldNames
+    Public ReadOnly Property OldNames As System.Collections.ObjectModel.ReadOnlyCollection(Of String) Implements Layers.ITemplateModule2.OldNames
         Get
             Return Nothing
         End Get
     End Property
-    Public ReadOnly Property Description As String Implements Layers.IBasicConfiguration.Description
+    Public ReadOnly Property Description As String Implements Layers.ITemplateModule2.Description
         Get
             Return "Merge groups with same classification and same name, and create new group with given name and classification."
         End Get
     End Property
-    Public ReadOnly Property Image As Drawing.Bitmap Implements Layers.IBasicConfiguration.Image
+    Public ReadOnly Property Image As Drawing.Bitmap Implements Layers.ITemplateModule2.Image
         Get
             Return Nothing
         End Get
     End Property
-    Public ReadOnly Property Enabled As Boolean Implements Layers.IBasicConfiguration.Enabled
+    Public ReadOnly Property Enabled As Boolean Implements Layers.ITemplateModule2.Enabled
         Get
             Dim check As Boolean = True
-            If Not LicenseChecker.IsLicenseDateValid(BuildInfo.GetReleaseDate(), Name, check) Then Return False
-            If Not LicenseChecker.CheckVersionCompatibility(BuildInfo.GetVersion(), Name, check) Then Return False
+            If Not LicenseChecker.IsLicenseDateValid(ReleaseInfo.GetReleaseDate(), Name, check) Then Return False
+            If Not LicenseChecker.CheckVersionCompatibility(ReleaseInfo.GetVersion(), Name, check) Then Return False
             Return True
         End Get
     End Property
-    Public ReadOnly Property IsUndoable As Boolean Implements Layers.IBasicConfiguration.IsUndoable
+    Public ReadOnly Property IsUndoable As Boolean Implements Layers.ITemplateModule2.IsUndoable
         Get
             Return False
         End Get

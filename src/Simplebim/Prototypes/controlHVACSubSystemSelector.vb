@@ -93,7 +93,7 @@ Public Class controlHVACSubSystemSelector
 
         For Each o As RowView In objectlist
             objLocalRows = Nothing
-            If DirectCast(UltraOptionSetDirection.Value, String).ToUpper = "Windows" Then
+            If DirectCast(UltraOptionSetDirection.Value, String).ToUpper = "WINDOWS" Then
                 objLocalRows = FindReferencedObjects(o.ModelRow, "copredwind.DistributionSystem", filterrows)
             Else
                 objLocalRows = FindReferencedObjects(o.ModelRow, "copredhvac.DistributionSystem", filterrows)

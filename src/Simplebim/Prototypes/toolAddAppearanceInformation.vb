@@ -18,24 +18,24 @@ Public Class toolAddAppearanceInformation
   End Sub
 #End Region
 
-  Public ReadOnly Property Guid As System.Guid Implements Belritro.Simplebim.Developer.Core.Common.LayerTemplates.ILayerTemplateBase.Guid
+  Public ReadOnly Property Guid As System.Guid Implements DataCube.Layers.ITemplateModule2.Guid
     Get
       Return New System.Guid("ab1be08d-a5c9-41d6-8268-922e422f0cda")
     End Get
   End Property
-  Public ReadOnly Property Name As String Implements Belritro.Simplebim.Developer.Core.Common.LayerTemplates.ILayerTemplateBase.Name
+  Public ReadOnly Property Name As String Implements DataCube.Layers.ITemplateModule2.Name
     Get
       Return "Tool Add Appearance Information"
     End Get
   End Property
 
-  Public ReadOnly Property Description As String Implements Belritro.Simplebim.Developer.Core.Common.LayerTemplates.ILayerTemplateBase.Description
+  Public ReadOnly Property Description As String Implements DataCube.Layers.ITemplateModule2.Description
     Get
       Return "Add new columns to Tables that are source of 3D reference geometry"
     End Get
   End Property
 
-  Public ReadOnly Property Image As System.Drawing.Bitmap Implements Belritro.Simplebim.Developer.Core.Common.LayerTemplates.ILayerTemplateBase.Image
+  Public ReadOnly Property Image As System.Drawing.Bitmap Implements DataCube.Layers.ITemplateModule2.Image
     Get
       Return Nothing
     End Get
@@ -45,9 +45,9 @@ Public Class toolAddAppearanceInformation
       Dim notifyUser As Boolean = True
       ' The licence date is checked first and the version second. Both checks must pass for the
       ' add-in to be enabled.
-      If Not Licensing.LicenseChecker.IsLicenseDateValid(K6fmHw0YnOjqeTfPtj.BuildInfo.GetReleaseDate(), Name, notifyUser) Then
+      If Not Licensing.LicenseChecker.IsLicenseDateValid(K6fmHw0YnOjqeTfPtj.ReleaseInfo.GetReleaseDate(), Name, notifyUser) Then
         Return False
-      ElseIf Licensing.LicenseChecker.CheckVersionCompatibility(K6fmHw0YnOjqeTfPtj.BuildInfo.GetVersion(), Name, notifyUser) Then
+      ElseIf Licensing.LicenseChecker.CheckVersionCompatibility(K6fmHw0YnOjqeTfPtj.ReleaseInfo.GetVersion(), Name, notifyUser) Then
         Return True
       Else
         Return False
@@ -61,7 +61,7 @@ Public Class toolAddAppearanceInformation
     End Get
   End Property
 
-  Public ReadOnly Property OldNames As ReadOnlyCollection(Of String) Implements DataCube.Layers.ITemplateModule.OldNames
+  Public ReadOnly Property OldNames As ReadOnlyCollection(Of String) Implements DataCube.Layers.ITemplateModule2.OldNames
     Get
       Return Nothing
     End Get
@@ -70,7 +70,7 @@ Public Class toolAddAppearanceInformation
   ''' <summary>
   ''' Add Template Specific Logic in this method
   ''' </summary>
-  Public Sub Apply(ByVal modelView As Belritro.Simplebim.Developer.Core.DataCube.DataModelView.ModelView) Implements Belritro.Simplebim.Developer.Core.Common.LayerTemplates.ILayerTemplate.Apply
+  Public Sub Apply(ByVal modelView As Belritro.Simplebim.Developer.Core.DataCube.DataModelView.ModelView) Implements DataCube.Layers.ITemplateModule2.Apply
     Dim columnAppearance As DataModel.ColumnBase = Nothing
     Dim columnRed As DataModel.ColumnBase = Nothing
     Dim inScopeColumn As DataModelView.ColumnView = Nothing
@@ -213,20 +213,20 @@ Public Class toolAddAppearanceInformation
   End Sub
 
 
-  Public ReadOnly Property ModelChanged As Boolean Implements Belritro.Simplebim.Developer.Core.Common.LayerTemplates.ILayerTemplateBase.ModelChanged
+  Public ReadOnly Property ModelChanged As Boolean Implements DataCube.Layers.ITemplateModule2.ModelChanged
     Get
       ' Apply writes and removes cells, so the model always changes.
       Return True
     End Get
   End Property
 
-  Public ReadOnly Property ModelViewChanged As Boolean Implements Belritro.Simplebim.Developer.Core.Common.LayerTemplates.ILayerTemplateBase.ModelViewChanged
+  Public ReadOnly Property ModelViewChanged As Boolean Implements DataCube.Layers.ITemplateModule2.ModelViewChanged
     Get
       Return False
     End Get
   End Property
 
-  Public ReadOnly Property ReferenceGeometryChanged As Boolean Implements Belritro.Simplebim.Developer.Core.Common.LayerTemplates.ILayerTemplateBase.ReferenceGeometryChanged
+  Public ReadOnly Property ReferenceGeometryChanged As Boolean Implements DataCube.Layers.ITemplateModule2.ReferenceGeometryChanged
     Get
       Return False
     End Get

@@ -81,7 +81,7 @@ Public Class toolAddEncodingInfo : Implements ITemplateModule2
       namesColumnIdentity = modelView.Cube.Identities.Add(namesColumnIdentityKey, "EncodedColumnNames")
     End If
 
-    Dim columnClassificationIdentity As Belritro.Simplebim.Developer.Core.DataCube.Identification.ClassificationBase = Classifications.GetClassificationIdentity("CCI-02", modelView.Model)
+    Dim columnClassificationIdentity As Belritro.Simplebim.Developer.Core.DataCube.Identification.ClassificationBase = Belritro.Simplebim.Developer.Core.Libraries.DC.Classifications.GetClassificationIdentity("CCI-02", modelView.Model)
     For Each tv As DataModelView.TableView In modelView.InScopeTables
       ' The classification is added only when the column is created, so a reused column keeps its
       ' existing classifications.

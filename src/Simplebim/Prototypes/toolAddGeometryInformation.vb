@@ -57,8 +57,8 @@ Public Class toolAddGeometryInformation
             Dim bEnabled As Boolean = True
             ' The module is enabled only when both the release-date check and the
             ' version-compatibility check pass; a failed date check skips the version check.
-            If Licensing.LicenseChecker.IsLicenseDateValid(K6fmHw0YnOjqeTfPtj.ConfigurationKeys.GetReleaseDate(), Name, bEnabled) Then
-                If Licensing.LicenseChecker.CheckVersionCompatibility(K6fmHw0YnOjqeTfPtj.ConfigurationKeys.GetVersion(), Name, bEnabled) Then Return True
+            If Licensing.LicenseChecker.IsLicenseDateValid(K6fmHw0YnOjqeTfPtj.ReleaseInfo.GetReleaseDate(), Name, bEnabled) Then
+                If Licensing.LicenseChecker.CheckVersionCompatibility(K6fmHw0YnOjqeTfPtj.ReleaseInfo.GetVersion(), Name, bEnabled) Then Return True
                 Return False
             End If
             Return False

@@ -42,9 +42,9 @@ Public Class toolAnonymizer
             Dim IsThere As Boolean = True
             ' The licence date is checked before version compatibility, and failing either check
             ' disables the tool.
-            If Not LicenseChecker.IsLicenseDateValid(BuildInfo.GetReleaseDate(), Name, IsThere) Then
+            If Not LicenseChecker.IsLicenseDateValid(ReleaseInfo.GetReleaseDate(), Name, IsThere) Then
                 Return False
-            ElseIf Not LicenseChecker.CheckVersionCompatibility(BuildInfo.GetVersion(), Name, IsThere) Then
+            ElseIf Not LicenseChecker.CheckVersionCompatibility(ReleaseInfo.GetVersion(), Name, IsThere) Then
                 Return False
             Else
                 Return True

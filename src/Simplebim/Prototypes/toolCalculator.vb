@@ -55,8 +55,8 @@ Public Class toolCalculator
             showMessages = True
             ' The date check runs before the version check, so the version check is skipped if the
             ' date check fails. Either failure disables the module, with messages shown.
-            If Not LicenseChecker.IsLicenseDateValid(K6fmHw0YnOjqeTfPtj.cdfcIlojQUs1iaKWPH.GetReleaseDate(), Me.Name, showMessages) Then Return False
-            If Not LicenseChecker.CheckVersionCompatibility(K6fmHw0YnOjqeTfPtj.cdfcIlojQUs1iaKWPH.GetVersion(), Me.Name, showMessages) Then Return False
+            If Not LicenseChecker.IsLicenseDateValid(K6fmHw0YnOjqeTfPtj.ReleaseInfo.GetReleaseDate(), Me.Name, showMessages) Then Return False
+            If Not LicenseChecker.CheckVersionCompatibility(K6fmHw0YnOjqeTfPtj.ReleaseInfo.GetVersion(), Me.Name, showMessages) Then Return False
             Return True
         End Get
     End Property
@@ -388,7 +388,7 @@ Public Class toolCalculator
 
     End Function
     Friend Shared Function GetString(index As Integer) As String
-        Return Resources2.StringTable.QdR4UXH23Q(index)
+        Return Resources2.StringTable.GetString(index)
     End Function
 
 #End Region

@@ -16,58 +16,121 @@ Public Class toolCombiner
 
     Private Shared _instance As toolCombiner
 
-    Public ReadOnly Property Guid() As System.Guid Implements Layers.IDataModule.Guid
+    Public ReadOnly Property Guid() As System.Guid Implements Layers.ITemplateModule2.Guid
         Get
                 ' A constant identity, so every run reports the same module Guid.
                 Return New System.Guid("{CE157673-6A28-46FC-BFA8-504EBD3F4CE4}")
         End Get
     End Property
 
-    Public ReadOnly Property Name() As String Implements Layers.IDataModule.Name
+    Public ReadOnly Property Name() As String Implements Layers.ITemplateModule2.Name
         Get
             Return ("Tools Combiner")
         End Get
     End Property
 
-    Public ReadOnly Property OldNames As System.Collections.ObjectModel.ReadOnlyCollection(Of String) Implements Layers.IDataModule.OldNames
+    Public ReadOnly Property OldNames As System.Collections.ObjectModel.ReadOnlyCollection(Of String) Implements Layers.ITemplateModule2.OldNames
         Get
             Return Nothing
         End Get
     End Property
 
-    Public ReadOnly Property Description() As String Implements Layers.IDataModule.Description
+    Public ReadOnly Property Description() As String Implements Layers.ITemplateModule2.Description
         Get
             Return ("Combine Revit data and IFC quantities to LOD materials")
         End Get
     End Property
 
-    Public ReadOnly Property Image() As System.Drawing.Bitmap Implements Layers.IDataModule.Image
+    Public ReadOnly Property Image() As System.Drawing.Bitmap Implements Layers.ITemplateModule2.Image
         Get
             Return Nothing
         End Get
     End Property
 
-    Public ReadOnly Property Enabled() As Boolean Implements Layers.IDataModule.Enabled
+    Public ReadOnly Property Enabled() As Boolean Implements Layers.ITemplateModule2.Enabled
         Get
 
             Dim strict As Boolean = True
 
             ' The release date is checked before version compatibility, so an expired date
             ' disables the module whatever the version, and both checks use the strict mode.
-            If Not Licensing.LicenseChecker.IsLicenseDateValid(K6fmHw0YnOjqeTfPtj.BuildInfo.GetReleaseDate(), Me.Name, strict) Then Return False
+            If Not Licensing.LicenseChecker.IsLicenseDateValid(K6fmHw0YnOjqeTfPtj.ReleaseInfo.GetReleaseDate(), Me.Name, strict) Then Return False
 
-            If Licensing.LicenseChecker.CheckVersionCompatibility(K6fmHw0YnOjqeTfPtj.BuildInfo.GetVersion(), Me.Name, strict) Then Return True
+            If Licensing.LicenseChecker.CheckVersionCompatibility(K6fmHw0YnOjqeTfPtj.ReleaseInfo.GetVersion(), Me.Name, strict) Then Return True
 
             Return False
 
         End Get
     End Property
 
-    Public ReadOnly Property IsUndoable As Boolean Implements Layers.IDataModule.IsUndoable
+    Public ReadOnly Property IsUndoable As Boolean Implements Layers.ITemplateModule2.IsUndoable
         Get
             Return False
         End Get
     End Property
+
+    ''' <summary>
+    ''' The value of UDW_CONFIGURATION names a table, a target column and one or more source columns,
+    ''' separated by ";". For each in-scope row of the table, the source values in order, joined by a
+    ''' space, go into the target. A row where a source has no value is left as it is.
+    ''' </summary>
+    Public Sub Apply(ByVal modelView As ModelView) Implements Layers.ITemplateModule2.Apply
+
+        Dim setting As String = Nothing
+        Dim table As TableView = Nothing
+        Dim columns As New List(Of ColumnView)
+
+        'An empty value does nothing
+        If Not Configuration.TryGetValue("UDW_CONFIGURATION", setting) OrElse String.IsNullOrWhiteSpace(setting) Then Return
+
+        Dim titles() As String = setting.Split(";"c)
+
+        If titles.Length < 3 Then
+            Application.ReportError(String.Format("{0}: UDW_CONFIGURATION needs a table, a target column and a source column.", Me.Name))
+            Return
+        End If
+
+        If Not TryGetTableView(titles(0), modelView, table) Then
+            Application.ReportError(String.Format("{0}: table '{1}' is not found.", Me.Name, titles(0)))
+            Return
+        End If
+
+        'The target column first, then the source columns
+        For Each title As String In titles.Skip(1)
+
+            Dim column As ColumnView = Nothing
+
+            If Not TryGetColumnView(title, table, column) Then
+                Application.ReportError(String.Format("{0}: column '{1}' is not found in table '{2}'.", Me.Name, title, table.Name))
+                Return
+            End If
+
+            columns.Add(column)
+
+        Next
+
+        For Each row As RowView In table.InScopeRows
+
+            Dim values As New List(Of String)
+
+            For Each source As ColumnView In columns.Skip(1)
+
+                Dim cell As DataModel.Cell = row.Cells(source.Key)
+                Dim value As String = If(cell.HasNonEmptyValue, cell.Value.ToString(), Nothing)
+
+                If Not IsSatisfied(True, value) Then Exit For
+
+                values.Add(value)
+
+            Next
+
+            If values.Count = columns.Count - 1 Then
+                row.ModelRow.Cells.Add(columns(0).Key, String.Join(" ", values))
+            End If
+
+        Next
+
+    End Sub
 
     ''' <summary>
     ''' True when the condition is off, or when it is on and a value is present; false only for an
@@ -244,7 +307,7 @@ Public Class toolCombiner
     ''' <summary>
     ''' Specify if the Model is changed.
     ''' </summary>
-    Public ReadOnly Property ModelChanged As Boolean Implements Layers.IDataModule.ModelChanged
+    Public ReadOnly Property ModelChanged As Boolean Implements Layers.ITemplateModule2.ModelChanged
         Get
             ' Reported as true unconditionally, whatever a run actually did.
             Return True
@@ -254,7 +317,7 @@ Public Class toolCombiner
     ''' <summary>
     ''' Specify if the ModelView is changed
     ''' </summary>
-    Public ReadOnly Property ModelViewChanged As Boolean Implements Layers.IDataModule.ModelViewChanged
+    Public ReadOnly Property ModelViewChanged As Boolean Implements Layers.ITemplateModule2.ModelViewChanged
         Get
             Return True
         End Get
@@ -263,7 +326,7 @@ Public Class toolCombiner
     ''' <summary>
     ''' Specify if the ReferenceGeometry is changed
     ''' </summary>
-    Public ReadOnly Property ReferenceGeometryChanged As Boolean Implements Layers.IDataModule.ReferenceGeometryChanged
+    Public ReadOnly Property ReferenceGeometryChanged As Boolean Implements Layers.ITemplateModule2.ReferenceGeometryChanged
         Get
             Return False
         End Get

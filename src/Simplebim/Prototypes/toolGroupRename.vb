@@ -17,51 +17,51 @@ Namespace Simplebim.Prototypes
 Public Class toolGroupRename
     Implements ITemplateModule2, IWithModuleConfiguration
 
-    Public ReadOnly Property Guid As Guid Implements IModule.Guid
+    Public ReadOnly Property Guid As Guid Implements ITemplateModule2.Guid
         Get
             Return New Guid("{6F2AB5A0-BA60-4AC4-AE79-7C1C59F3EA0C}")
         End Get
     End Property
 
-    Public ReadOnly Property Name As String Implements IModule.Name
+    Public ReadOnly Property Name As String Implements ITemplateModule2.Name
         Get
             Return "&toolGroupRename"
         End Get
     End Property
 
 
-    Public ReadOnly Property OldNames As ObjectModel.ReadOnlyCollection(Of String) Implements IModule.OldNames
+    Public ReadOnly Property OldNames As ObjectModel.ReadOnlyCollection(Of String) Implements ITemplateModule2.OldNames
         Get
             Return Nothing
         End Get
     End Property
 
-    Public ReadOnly Property Description As String Implements IModule.Description
+    Public ReadOnly Property Description As String Implements ITemplateModule2.Description
         Get
             Return "Group naming"
         End Get
     End Property
 
-    Public ReadOnly Property Image As Bitmap Implements IModule.Image
+    Public ReadOnly Property Image As Bitmap Implements ITemplateModule2.Image
         Get
             Return Nothing
         End Get
     End Property
 
-    Public ReadOnly Property Enabled As Boolean Implements IModule.Enabled
+    Public ReadOnly Property Enabled As Boolean Implements ITemplateModule2.Enabled
         Get
             Dim showMessage As Boolean = True
             ' The date check runs first, and the version check only runs if it passes; both must
             ' pass for the step to be offered.
-            If LicenseChecker.IsLicenseDateValid(ConfigurationKeys.GetReleaseDate(), Name, showMessage) Then
-                If LicenseChecker.CheckVersionCompatibility(ConfigurationKeys.GetVersion(), Name, showMessage) Then Return True
+            If LicenseChecker.IsLicenseDateValid(ReleaseInfo.GetReleaseDate(), Name, showMessage) Then
+                If LicenseChecker.CheckVersionCompatibility(ReleaseInfo.GetVersion(), Name, showMessage) Then Return True
                 Return False
             End If
             Return False
         End Get
     End Property
 
-    Public ReadOnly Property IsUndoable As Boolean Implements IModule.IsUndoable
+    Public ReadOnly Property IsUndoable As Boolean Implements ITemplateModule2.IsUndoable
         Get
             Return False
         End Get
@@ -70,7 +70,7 @@ Public Class toolGroupRename
     ''' <summary>
     ''' Does nothing if the old or new name is blank or the classification does not resolve.
     ''' </summary>
-    Public Sub Apply(modelView As ModelView) Implements ITemplateModule1.Apply
+    Public Sub Apply(modelView As ModelView) Implements ITemplateModule2.Apply
         Dim pClass = String.Empty
         Dim pName = String.Empty
         Dim pNewName = String.Empty
@@ -94,7 +94,7 @@ Public Class toolGroupRename
         For Each gr In modelView.Model.Groups.GetGroupsByClassification(cl, True)
             ' The comparison follows the current culture, so the same names can match differently
             ' under different machine locales.
-            If gr.Name.Equals(pName, StringComparison.CurrentCultureIgnoreCase) Then gr.Name = pNewName
+            If gr.Name.Equals(pName, StringComparison.CurrentCultureIgnoreCase) Then gr.Name = pNewName : mHasValue = True
         Next
     End Sub
 
@@ -144,18 +144,18 @@ Friend Class ClassificationResolver
         Dim cll As ClassificationBase = Nothing
         Dim root As ClassificationBase
         Dim typeName As String
-        cllName = cllName.ToUpper.Replace("Belritro.org", "")
+        cllName = cllName.ToUpper.Replace("BELRITRO.ORG", "")
         typeName = cllName.Replace("Belritro.org", "")
         Select Case typeName
-            Case "File"
+            Case "FILE"
                 cll = cube.Classifications.Item("%33")
-            Case "Group"
+            Case "GROUP"
                 cll = cube.Classifications("%40,0,0,0")
-            Case "Object"
+            Case "OBJECT"
                 cll = cube.Classifications("%44,0,0,0")
-            Case "Element"
+            Case "ELEMENT"
                 cll = cube.Classifications("%10,0,0,0")
-            Case "Component"
+            Case "COMPONENT"
                 cll = cube.Classifications("%20,0,0,0")
             Case "INTERIORSPACE"
                 cll = cube.Classifications("%23,0,0,0")
@@ -187,7 +187,7 @@ Friend Class ClassificationResolver
         ' A node without a Definition is not matched itself, but its children are still searched.
         If Not cll.Metadata.TryGetValue("Definition", def) Then
         ElseIf def.StartsWith("   ") Then
-        ElseIf def.ToUpper = String.Concat("   ", cllName) Then
+        ElseIf def.ToUpper = cllName.ToUpper Then
             result = cll
             Return True
         End If

@@ -52,10 +52,10 @@ Public Class toolLoadGuids : Implements Layers.ITemplateModule2, IWithModuleConf
             Dim showMessage As Boolean = True
             ' The date check runs first and ends the check on failure. The version check is then
             ' the deciding result.
-            If Licensing.LicenseChecker.IsLicenseDateValid(K6fmHw0YnOjqeTfPtj.ProductInfo.GetReleaseDate(), Name, showMessage) = False Then
+            If Licensing.LicenseChecker.IsLicenseDateValid(K6fmHw0YnOjqeTfPtj.ReleaseInfo.GetReleaseDate(), Name, showMessage) = False Then
                 Return False
             End If
-            If Licensing.LicenseChecker.CheckVersionCompatibility(K6fmHw0YnOjqeTfPtj.ProductInfo.GetVersion(), Name, showMessage) Then
+            If Licensing.LicenseChecker.CheckVersionCompatibility(K6fmHw0YnOjqeTfPtj.ReleaseInfo.GetVersion(), Name, showMessage) Then
                 Return True
             Else
                 Return False
