@@ -16,12 +16,14 @@ Imports HostVersion = Belritro.Simplebim.Developer.Core.Version
 ''' C (no geometry); it also reaches the window system W, and through it product D.
 ''' </summary>
 Public Class PaletteTests
+    Implements IDisposable
 
     Private ReadOnly _model As New Model(New Cube)
     Private ReadOnly _objects As Table = _model.Tables.Add(_model.Cube.Identities.Add("Objects", "Objects"))
     Private ReadOnly _palette3D As New palette3DBase
     Private ReadOnly _player As SingleModelPlayer
     Private ReadOnly _control As controlHVACSubSystemSelector
+    Private ReadOnly _window As New Windows.Forms.Form
 
     Public Sub New()
         Dim a = AddRow("A", True)
@@ -38,7 +40,13 @@ Public Class PaletteTests
         Dim palette As New paletteHVACSubSystemSelector
         palette.SetPlayer(_player)
         _control = DirectCast(palette.UserControl, controlHVACSubSystemSelector)
+        _window.Controls.Add(_control)
+        _window.Show()
         _control.UltraCheckEditorOn.Checked = True
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _window.Dispose()
     End Sub
 
     Private Function Column(name As String, type As ColumnType) As ColumnBase

@@ -68,14 +68,13 @@ Namespace Belritro.Simplebim.Developer.Core.DataCube.DataModel
         Friend Sub New(model As Model, identity As IdentityBase)
             Me.Model = model
             Identities.Add(identity)
-            Columns = New ColumnCollection(Me)
-            Rows = New TableRowCollection(Me)
+                        Rows = New TableRowCollection(Me)
         End Sub
 
         Public ReadOnly Property Model As Model
         Public ReadOnly Property Identities As New ItemIdentityCollection
         Public ReadOnly Property Classifications As New ItemClassificationCollection
-        Public ReadOnly Property Columns As ColumnCollection
+        Public ReadOnly Property Columns As New ColumnCollection
         Public ReadOnly Property Rows As TableRowCollection
 
         Public ReadOnly Property Cube As Cube
@@ -115,16 +114,10 @@ Namespace Belritro.Simplebim.Developer.Core.DataCube.DataModel
     Public Class ColumnCollection
         Inherits List(Of ColumnBase)
 
-        Private ReadOnly _table As Table
-
         ''' <summary>
         ''' Raised for each new column, so that the views of the table take it into their scope.
         ''' </summary>
         Friend Event ColumnAdded(column As ColumnBase)
-
-        Friend Sub New(table As Table)
-            _table = table
-        End Sub
 
         Default Public Overloads ReadOnly Property Item(key As String) As ColumnBase
             Get
@@ -148,11 +141,11 @@ Namespace Belritro.Simplebim.Developer.Core.DataCube.DataModel
             If column IsNot Nothing Then Return column
             Select Case type
                 Case ColumnType.Text, ColumnType.String, ColumnType.StringColumn
-                    column = New StringColumn(_table, identity, type, aggregation)
+                    column = New StringColumn(identity, type, aggregation)
                 Case ColumnType.Measure
-                    column = New MeasureValueColumn(_table, identity, aggregation, Units.UnitType.Length)
+                    column = New MeasureValueColumn(identity, aggregation, Units.UnitType.Length)
                 Case Else
-                    column = New ColumnBase(_table, identity, type, aggregation)
+                    column = New ColumnBase(identity, type, aggregation)
             End Select
             Return Added(column)
         End Function
@@ -160,7 +153,7 @@ Namespace Belritro.Simplebim.Developer.Core.DataCube.DataModel
         Public Overloads Function Add(identity As IdentityBase, unit As Units.UnitType, aggregation As AggregationType) As MeasureValueColumn
             Dim column As ColumnBase = Item(identity.Key)
             If column IsNot Nothing Then Return DirectCast(column, MeasureValueColumn)
-            Return DirectCast(Added(New MeasureValueColumn(_table, identity, aggregation, unit)), MeasureValueColumn)
+            Return DirectCast(Added(New MeasureValueColumn(identity, aggregation, unit)), MeasureValueColumn)
         End Function
 
         Private Function Added(column As ColumnBase) As ColumnBase
@@ -173,14 +166,12 @@ Namespace Belritro.Simplebim.Developer.Core.DataCube.DataModel
 
     Public Class ColumnBase
 
-        Friend Sub New(table As Table, identity As IdentityBase, type As ColumnType, aggregation As AggregationType)
-            Me.Table = table
+        Friend Sub New(identity As IdentityBase, type As ColumnType, aggregation As AggregationType)
             Me.Identity = identity
             ColumnType = type
             AggregationType = aggregation
         End Sub
 
-        Public ReadOnly Property Table As Table
         Public ReadOnly Property Identity As IdentityBase
         Public ReadOnly Property ColumnType As ColumnType
         Public ReadOnly Property AggregationType As AggregationType
@@ -448,8 +439,8 @@ Namespace Belritro.Simplebim.Developer.Core.DataCube.DataModel.Columns
     Public Class StringColumn
         Inherits ColumnBase
 
-        Friend Sub New(table As Table, identity As IdentityBase, type As ColumnType, aggregation As AggregationType)
-            MyBase.New(table, identity, type, aggregation)
+        Friend Sub New(identity As IdentityBase, type As ColumnType, aggregation As AggregationType)
+            MyBase.New(identity, type, aggregation)
         End Sub
 
     End Class
@@ -457,8 +448,8 @@ Namespace Belritro.Simplebim.Developer.Core.DataCube.DataModel.Columns
     Public Class MeasureValueColumn
         Inherits ColumnBase
 
-        Friend Sub New(table As Table, identity As IdentityBase, aggregation As AggregationType, unit As Units.UnitType)
-            MyBase.New(table, identity, ColumnType.Measure, aggregation)
+        Friend Sub New(identity As IdentityBase, aggregation As AggregationType, unit As Units.UnitType)
+            MyBase.New(identity, ColumnType.Measure, aggregation)
             UnitType = unit
         End Sub
 
@@ -529,7 +520,6 @@ Namespace Belritro.Simplebim.Developer.Core.DataCube.DataModel.CellValues
 
     Public Enum ReferenceListType
         Unordered
-        Ordered
     End Enum
 
     Public Class ReferenceValueList

@@ -109,7 +109,7 @@ Namespace Belritro.Simplebim.Developer.Core.DataCube.DataModelView
         End Sub
 
         Private Sub OnColumnAdded(column As ColumnBase)
-            InScopeColumns.Add(New ColumnView(Me, column))
+            InScopeColumns.Add(New ColumnView(column))
         End Sub
 
         Public ReadOnly Property ModelView As ModelView
@@ -198,12 +198,10 @@ Namespace Belritro.Simplebim.Developer.Core.DataCube.DataModelView
 
     Public Class ColumnView
 
-        Friend Sub New(table As TableView, column As ColumnBase)
-            Me.Table = table
+        Friend Sub New(column As ColumnBase)
             ModelColumn = column
         End Sub
 
-        Public ReadOnly Property Table As TableView
         Public ReadOnly Property ModelColumn As ColumnBase
 
         ''' <summary>
