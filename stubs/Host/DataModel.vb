@@ -68,7 +68,7 @@ Namespace Belritro.Simplebim.Developer.Core.DataCube.DataModel
         Friend Sub New(model As Model, identity As IdentityBase)
             Me.Model = model
             Identities.Add(identity)
-                        Rows = New TableRowCollection(Me)
+            Rows = New TableRowCollection(Me)
         End Sub
 
         Public ReadOnly Property Model As Model
@@ -96,16 +96,19 @@ Namespace Belritro.Simplebim.Developer.Core.DataCube.DataModel
         End Property
 
         Public Function TryGetColumn(identity As IdentityBase, ByRef column As ColumnBase) As Boolean
-            Return TryGetColumn(identity.Key, column)
+            Return Found(Columns(identity.Key), column)
         End Function
 
         ''' <summary>
         ''' Finds the column by its key, else by its name.
         ''' </summary>
         Public Function TryGetColumn(keyOrName As String, ByRef column As ColumnBase) As Boolean
-            Dim found As ColumnBase = If(Columns(keyOrName), Columns.FirstOrDefault(Function(c) c.Name = keyOrName))
-            If found Is Nothing Then Return False
-            column = found
+            Return Found(If(Columns(keyOrName), Columns.FirstOrDefault(Function(c) c.Name = keyOrName)), column)
+        End Function
+
+        Private Shared Function Found(match As ColumnBase, ByRef column As ColumnBase) As Boolean
+            If match Is Nothing Then Return False
+            column = match
             Return True
         End Function
 
