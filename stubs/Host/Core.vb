@@ -122,6 +122,19 @@ Namespace Belritro.Simplebim.Developer.Core
 
     End Class
 
+    ''' <summary>
+    ''' The Try pattern of the stand-in: True, with the match in result, when there is a match.
+    ''' </summary>
+    Friend Module TryPattern
+
+        Friend Function TryAssign(Of T As Class)(match As T, ByRef result As T) As Boolean
+            If match Is Nothing Then Return False
+            result = match
+            Return True
+        End Function
+
+    End Module
+
     Public Interface IWithModuleConfiguration
         ReadOnly Property Configuration As ModuleConfiguration
     End Interface

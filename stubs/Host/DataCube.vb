@@ -96,10 +96,7 @@ Namespace Belritro.Simplebim.Developer.Core.DataCube.Identification
         End Property
 
         Public Function TryGetValue(key As String, ByRef identity As IdentityBase) As Boolean
-            Dim found = Item(key)
-            If found Is Nothing Then Return False
-            identity = found
-            Return True
+            Return TryAssign(Item(key), identity)
         End Function
 
         Public Overloads Function Add(key As String, name As String) As IdentityBase

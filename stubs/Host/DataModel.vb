@@ -96,20 +96,14 @@ Namespace Belritro.Simplebim.Developer.Core.DataCube.DataModel
         End Property
 
         Public Function TryGetColumn(identity As IdentityBase, ByRef column As ColumnBase) As Boolean
-            Return Found(Columns(identity.Key), column)
+            Return TryAssign(Columns(identity.Key), column)
         End Function
 
         ''' <summary>
         ''' Finds the column by its key, else by its name.
         ''' </summary>
         Public Function TryGetColumn(keyOrName As String, ByRef column As ColumnBase) As Boolean
-            Return Found(If(Columns(keyOrName), Columns.FirstOrDefault(Function(c) c.Name = keyOrName)), column)
-        End Function
-
-        Private Shared Function Found(match As ColumnBase, ByRef column As ColumnBase) As Boolean
-            If match Is Nothing Then Return False
-            column = match
-            Return True
+            Return TryAssign(If(Columns(keyOrName), Columns.FirstOrDefault(Function(c) c.Name = keyOrName)), column)
         End Function
 
     End Class

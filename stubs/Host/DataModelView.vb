@@ -52,21 +52,11 @@ Namespace Belritro.Simplebim.Developer.Core.DataCube.DataModelView
         End Property
 
         Public Function TryGetInScopeRow(reference As ReferenceValue, ByRef rowView As RowView) As Boolean
-            Dim found = InScopeRows.Find(Function(r) r.ModelRow.Reference Is reference)
-            If found Is Nothing Then Return False
-            rowView = found
-            Return True
+            Return TryAssign(InScopeRows.Find(Function(r) r.ModelRow.Reference Is reference), rowView)
         End Function
 
         Public Function TryGetInScopeColumn(key As String, ByRef columnView As ColumnView) As Boolean
-            For Each table In InScopeTables
-                Dim found = table.InScopeColumns(key)
-                If found IsNot Nothing Then
-                    columnView = found
-                    Return True
-                End If
-            Next
-            Return False
+            Return TryAssign(InScopeTables.Select(Function(t) t.InScopeColumns(key)).FirstOrDefault(Function(c) c IsNot Nothing), columnView)
         End Function
 
         Public Function GetActors3DReferencedByRow(rowView As RowView) As Actor3DKeyCollection
@@ -282,10 +272,7 @@ Namespace Belritro.Simplebim.Developer.Core.DataCube.DataModelView
         End Function
 
         Public Function TryGetGroup(group As RowGroupBase, ByRef view As RowViewGroup) As Boolean
-            Dim found = Find(Function(g) g.ModelGroup Is group)
-            If found Is Nothing Then Return False
-            view = found
-            Return True
+            Return TryAssign(Find(Function(g) g.ModelGroup Is group), view)
         End Function
 
     End Class
