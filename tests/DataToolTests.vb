@@ -1,6 +1,7 @@
 Imports Belritro.Simplebim.Developer.Core
 Imports Belritro.Simplebim.Developer.Core.DataCube
 Imports Belritro.Simplebim.Developer.Core.DataCube.DataModel
+Imports Belritro.Simplebim.Developer.Core.DataCube.DataModel.CellValues
 Imports Belritro.Simplebim.Developer.Core.DataCube.DataModel.Columns
 Imports Belritro.Simplebim.Developer.Core.DataCube.DataModelView
 Imports Simplebim.Prototypes
@@ -83,6 +84,22 @@ Public Class DataToolTests
 
         Assert.Equal({"Tools Combiner: column 'Thickness' is not found in table 'Walls'."}, Application.ReportedErrors)
         Assert.Equal("kept", row.Cells("Target").Value)
+    End Sub
+
+    <Fact>
+    Public Sub ReferenceListHelperWritesBackTheUnmarkedReferences()
+        Dim column = _table.Columns.Add(_model.Cube.Identities.Add("Items", "Items"), ColumnType.Reference)
+        Dim a = _table.Rows.Add(), b = _table.Rows.Add(), c = _table.Rows.Add()
+        a.Cells.Add(column.Key, New ReferenceValueList From {a.Reference, b.Reference, c.Reference})
+        For Each row In {a, b}
+            Dim helper As New RemoveFromReferenceValueListHelper(row, column)
+            helper.LoadReferenceValues()
+            helper.MarkReference(b)
+            helper.WriteBackReferences()
+        Next
+
+        Assert.Equal({a.Reference, c.Reference}, DirectCast(a.Cells(column.Key).Value, ReferenceValueList))
+        Assert.Empty(DirectCast(b.Cells(column.Key).Value, ReferenceValueList))
     End Sub
 
 End Class

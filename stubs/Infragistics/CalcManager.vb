@@ -38,6 +38,7 @@ End Namespace
 Namespace Infragistics.Win.UltraWinCalcManager
 
     Public Class UltraCalcManager
+        Inherits ComponentModel.Component
 
         Public ReadOnly Property NamedReferences As New Dictionary(Of String, String)
 

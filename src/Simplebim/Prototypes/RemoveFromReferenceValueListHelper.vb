@@ -48,9 +48,10 @@ Public Class RemoveFromReferenceValueListHelper
     End Sub
 
     Friend Sub WriteBackReferences()
-        Dim newReferenceValueList As New ReferenceValueList(_existingReferenceValueList.Count, _existingReferenceValueList.ListType)
+        Dim newReferenceValueList As New ReferenceValueList()
 
         If _existingReferenceValueList IsNot Nothing Then
+            newReferenceValueList = New ReferenceValueList(_existingReferenceValueList.Count, _existingReferenceValueList.ListType)
             ' Keeps every unmarked reference in its original order. For example, the list A, B, C
             ' with B marked is written back as A, C.
             For Each r As ReferenceValue In _existingReferenceValueList
@@ -70,7 +71,7 @@ Public Class RemoveFromReferenceValueListHelper
         Return GetReferencedByRow().GetHashCode() Xor GetColumn().GetHashCode()
     End Function
 
-    Public Overloads Function Equals(obj As Object) As Boolean
+    Public Overrides Function Equals(obj As Object) As Boolean
         If obj Is Nothing OrElse TypeOf obj IsNot RemoveFromReferenceValueListHelper Then
             Return False
         End If

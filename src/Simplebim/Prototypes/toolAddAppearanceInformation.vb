@@ -222,7 +222,8 @@ Public Class toolAddAppearanceInformation
 
   Public ReadOnly Property ModelViewChanged As Boolean Implements DataCube.Layers.ITemplateModule2.ModelViewChanged
     Get
-      Return False
+      ' Apply may include the columns it creates in the view.
+      Return True
     End Get
   End Property
 

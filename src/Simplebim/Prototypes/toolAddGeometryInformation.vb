@@ -635,130 +635,132 @@ Public Class toolAddGeometryInformation
         ' early, it describes the item that produced the label.
         Dim bIsMappedItem As Boolean
 
-        For Each row In modelView.InScopeTables
+        Try
+            For Each row In modelView.InScopeTables
 
-            Dim Table As DataModel.Table = row.ModelTable
+                Dim Table As DataModel.Table = row.ModelTable
 
-            If Table.Classifications.Contains(InheritanceHierarchyKey) Then
-                For Each moRow In row.InScopeRows
-                    ' Reset per row. Once True, the rest of this row's representations are
-                    ' skipped.
-                    Dim addedLabelProperty As Boolean = False
-                    Dim IfcProduct = DirectCast(Libraries.IFC4.Models.Ifc4.Factory.GetWrapper(moRow.ModelRow), Libraries.IFC4.Models.Ifc4.IfcProduct)
-                    If IfcProduct.Representation IsNot Nothing Then
-                        Dim commentsPropertyColumn As DataModel.Columns.StringColumn = Nothing
-                        ' Representations are taken in model order, and only the first one that
-                        ' produces a label gets its identifier recorded.
-                        For Each RepresentationMap In IfcProduct.Representation.Representations
-                            For Each RepresentationMapItem In RepresentationMap.Items
-                                Dim geometryItem As Libraries.IFC4.Models.Ifc4.IfcRepresentationItem = Nothing
+                If Table.Classifications.Contains(InheritanceHierarchyKey) Then
+                    For Each moRow In row.InScopeRows
+                        ' Reset per row. Once True, the rest of this row's representations are
+                        ' skipped.
+                        Dim addedLabelProperty As Boolean = False
+                        Dim IfcProduct = DirectCast(Libraries.IFC4.Models.Ifc4.Factory.GetWrapper(moRow.ModelRow), Libraries.IFC4.Models.Ifc4.IfcProduct)
+                        If IfcProduct.Representation IsNot Nothing Then
+                            Dim commentsPropertyColumn As DataModel.Columns.StringColumn = Nothing
+                            ' Representations are taken in model order, and only the first one that
+                            ' produces a label gets its identifier recorded.
+                            For Each RepresentationMap In IfcProduct.Representation.Representations
+                                For Each RepresentationMapItem In RepresentationMap.Items
+                                    Dim geometryItem As Libraries.IFC4.Models.Ifc4.IfcRepresentationItem = Nothing
 
-                                If TypeOf RepresentationMapItem Is Libraries.IFC4.Models.Ifc4.IfcMappedItem Then
+                                    If TypeOf RepresentationMapItem Is Libraries.IFC4.Models.Ifc4.IfcMappedItem Then
 
-                                    bIsMappedItem = True
+                                        bIsMappedItem = True
 
-                                    Dim revMappedItem = DirectCast(RepresentationMapItem, Libraries.IFC4.Models.Ifc4.IfcMappedItem)
+                                        Dim revMappedItem = DirectCast(RepresentationMapItem, Libraries.IFC4.Models.Ifc4.IfcMappedItem)
 
-                                    Dim revRepresentationMap = revMappedItem.MappingSource
+                                        Dim revRepresentationMap = revMappedItem.MappingSource
 
-                                    If revRepresentationMap IsNot Nothing Then
+                                        If revRepresentationMap IsNot Nothing Then
 
-                                        Dim revRepresentation As Libraries.IFC4.Models.Ifc4.IfcRepresentation = revRepresentationMap.MappedRepresentation
+                                            Dim revRepresentation As Libraries.IFC4.Models.Ifc4.IfcRepresentation = revRepresentationMap.MappedRepresentation
 
-                                        If revRepresentation IsNot Nothing Then
-                                            ' Only the last item of the mapped representation is
-                                            ' kept; earlier items in the same mapping source are
-                                            ' never classified. An empty or missing mapping leaves
-                                            ' geometryItem as Nothing, and the item is skipped.
-                                            For Each irevIfcProduct In revRepresentation.Items
-                                                geometryItem = irevIfcProduct
-                                            Next
+                                            If revRepresentation IsNot Nothing Then
+                                                ' Only the last item of the mapped representation is
+                                                ' kept; earlier items in the same mapping source are
+                                                ' never classified. An empty or missing mapping leaves
+                                                ' geometryItem as Nothing, and the item is skipped.
+                                                For Each irevIfcProduct In revRepresentation.Items
+                                                    geometryItem = irevIfcProduct
+                                                Next
+                                            End If
+
+                                        End If
+                                    Else
+                                        bIsMappedItem = False
+                                        geometryItem = RepresentationMapItem
+                                    End If
+
+                                    If geometryItem Is Nothing Then Continue For
+
+                                    ' The first item of a recognised kind ends the item loop. Items of
+                                    ' other kinds write nothing and the next item is tried.
+                                    If TypeOf geometryItem Is Libraries.IFC4.Models.Ifc4.IfcExtrudedAreaSolid Then
+
+                                        Dim IfcExtrudedAreaSolid = DirectCast(geometryItem, Libraries.IFC4.Models.Ifc4.IfcExtrudedAreaSolid)
+                                        commentsPropertyColumn = GetCommentsProperty(Table, $"OUTER_PROFILE_NAME", modelView)
+                                        ' OUTER_PROFILE_NAME is set even when the profile turns out to
+                                        ' be unrecognised. In that case addedLabelProperty stays
+                                        ' False, no identifier is written, and a later representation
+                                        ' may overwrite this value.
+                                        RemoveOrSetCellValue(moRow.ModelRow, commentsPropertyColumn, "EXTRUDED_AREA_SOLID")
+                                        addedLabelProperty = AddProfileInformationToRow(moRow.ModelRow, IfcExtrudedAreaSolid.SweptArea, modelView)
+                                        Exit For
+
+                                    ElseIf TypeOf geometryItem Is Libraries.IFC4.Models.Ifc4.IfcBooleanClippingResult Then
+
+                                        ' clsProfileIfcRepresentationMaps is shared by all rows and
+                                        ' keeps the previous row's profile when no profile is found.
+                                        ' It is only read when the call returns True.
+                                        If GetProfileDefOfIfcBooleanClippingResult(DirectCast(geometryItem, Libraries.IFC4.Models.Ifc4.IfcBooleanClippingResult), clsProfileIfcRepresentationMaps) Then
+                                            addedLabelProperty = AddProfileInformationToRow(moRow.ModelRow, clsProfileIfcRepresentationMaps, modelView)
                                         End If
 
-                                    End If
-                                Else
-                                    bIsMappedItem = False
-                                    geometryItem = RepresentationMapItem
-                                End If
+                                        commentsPropertyColumn = GetCommentsProperty(Table, $"OUTER_PROFILE_NAME", modelView)
+                                        ' A clipping result always counts as labelled. Without a
+                                        ' usable profile it is marked "_WITHOUT_PROFILE", so the
+                                        ' representation identifier is still recorded.
+                                        If Not addedLabelProperty Then
+                                            RemoveOrSetCellValue(moRow.ModelRow, commentsPropertyColumn, "BOOLEAN_CLIPPING_RESULT_WITHOUT_PROFILE")
+                                            addedLabelProperty = True
+                                        Else
+                                            RemoveOrSetCellValue(moRow.ModelRow, commentsPropertyColumn, "BOOLEAN_CLIPPING_RESULT")
+                                        End If
+                                        Exit For
 
-                                If geometryItem Is Nothing Then Continue For
+                                    ElseIf TypeOf geometryItem Is Libraries.IFC4.Models.Ifc4.IfcFacetedBrepWithVoids Then
 
-                                ' The first item of a recognised kind ends the item loop. Items of
-                                ' other kinds write nothing and the next item is tried.
-                                If TypeOf geometryItem Is Libraries.IFC4.Models.Ifc4.IfcExtrudedAreaSolid Then
-
-                                    Dim IfcExtrudedAreaSolid = DirectCast(geometryItem, Libraries.IFC4.Models.Ifc4.IfcExtrudedAreaSolid)
-                                    commentsPropertyColumn = GetCommentsProperty(Table, $"OUTER_PROFILE_NAME", modelView)
-                                    ' OUTER_PROFILE_NAME is set even when the profile turns out to
-                                    ' be unrecognised. In that case addedLabelProperty stays
-                                    ' False, no identifier is written, and a later representation
-                                    ' may overwrite this value.
-                                    RemoveOrSetCellValue(moRow.ModelRow, commentsPropertyColumn, "EXTRUDED_AREA_SOLID")
-                                    addedLabelProperty = AddProfileInformationToRow(moRow.ModelRow, IfcExtrudedAreaSolid.SweptArea, modelView)
-                                    Exit For
-
-                                ElseIf TypeOf geometryItem Is Libraries.IFC4.Models.Ifc4.IfcBooleanClippingResult Then
-
-                                    ' clsProfileIfcRepresentationMaps is shared by all rows and
-                                    ' keeps the previous row's profile when no profile is found.
-                                    ' It is only read when the call returns True.
-                                    If GetProfileDefOfIfcBooleanClippingResult(DirectCast(geometryItem, Libraries.IFC4.Models.Ifc4.IfcBooleanClippingResult), clsProfileIfcRepresentationMaps) Then
-                                        addedLabelProperty = AddProfileInformationToRow(moRow.ModelRow, clsProfileIfcRepresentationMaps, modelView)
-                                    End If
-
-                                    commentsPropertyColumn = GetCommentsProperty(Table, $"OUTER_PROFILE_NAME", modelView)
-                                    ' A clipping result always counts as labelled. Without a
-                                    ' usable profile it is marked "_WITHOUT_PROFILE", so the
-                                    ' representation identifier is still recorded.
-                                    If Not addedLabelProperty Then
-                                        RemoveOrSetCellValue(moRow.ModelRow, commentsPropertyColumn, "BOOLEAN_CLIPPING_RESULT_WITHOUT_PROFILE")
+                                        commentsPropertyColumn = GetCommentsProperty(Table, $"OUTER_PROFILE_NAME", modelView)
+                                        RemoveOrSetCellValue(moRow.ModelRow, commentsPropertyColumn, "FACETED_BREP_WITH_VOIDS")
                                         addedLabelProperty = True
+                                        Exit For
+
+                                    ElseIf TypeOf geometryItem Is Libraries.IFC4.Models.Ifc4.IfcFacetedBrep Then
+
+                                        commentsPropertyColumn = GetCommentsProperty(Table, $"OUTER_PROFILE_NAME", modelView)
+                                        RemoveOrSetCellValue(moRow.ModelRow, commentsPropertyColumn, "FACETED_BREP")
+                                        addedLabelProperty = True
+                                        Exit For
+
+                                    End If
+
+                                Next
+
+                                ' Written once per row, for the representation that produced the
+                                ' label; the outer Exit For stops any later representation from
+                                ' replacing it.
+                                If addedLabelProperty Then
+                                    commentsPropertyColumn = GetCommentsProperty(Table, $"REPRESENTATION_IDENTIFIER", modelView)
+                                    If Not bIsMappedItem Then
+                                        RemoveOrSetCellValue(moRow.ModelRow, commentsPropertyColumn, RepresentationMap.RepresentationIdentifier)
                                     Else
-                                        RemoveOrSetCellValue(moRow.ModelRow, commentsPropertyColumn, "BOOLEAN_CLIPPING_RESULT")
+                                        ' Mapped geometry is marked by suffix: an identifier of "Body"
+                                        ' is stored as "Body (MAPPED)". A null identifier gives "
+                                        ' (MAPPED)", which is stored rather than removed.
+                                        RemoveOrSetCellValue(moRow.ModelRow, commentsPropertyColumn, String.Format("{0} (MAPPED)", RepresentationMap.RepresentationIdentifier))
                                     End If
                                     Exit For
-
-                                ElseIf TypeOf geometryItem Is Libraries.IFC4.Models.Ifc4.IfcFacetedBrepWithVoids Then
-
-                                    commentsPropertyColumn = GetCommentsProperty(Table, $"OUTER_PROFILE_NAME", modelView)
-                                    RemoveOrSetCellValue(moRow.ModelRow, commentsPropertyColumn, "FACETED_BREP_WITH_VOIDS")
-                                    addedLabelProperty = True
-                                    Exit For
-
-                                ElseIf TypeOf geometryItem Is Libraries.IFC4.Models.Ifc4.IfcFacetedBrep Then
-
-                                    commentsPropertyColumn = GetCommentsProperty(Table, $"OUTER_PROFILE_NAME", modelView)
-                                    RemoveOrSetCellValue(moRow.ModelRow, commentsPropertyColumn, "FACETED_BREP")
-                                    addedLabelProperty = True
-                                    Exit For
-
                                 End If
-
                             Next
 
-                            ' Written once per row, for the representation that produced the
-                            ' label; the outer Exit For stops any later representation from
-                            ' replacing it.
-                            If addedLabelProperty Then
-                                commentsPropertyColumn = GetCommentsProperty(Table, $"REPRESENTATION_IDENTIFIER", modelView)
-                                If Not bIsMappedItem Then
-                                    RemoveOrSetCellValue(moRow.ModelRow, commentsPropertyColumn, RepresentationMap.RepresentationIdentifier)
-                                Else
-                                    ' Mapped geometry is marked by suffix: an identifier of "Body"
-                                    ' is stored as "Body (MAPPED)". A null identifier gives "
-                                    ' (MAPPED)", which is stored rather than removed.
-                                    RemoveOrSetCellValue(moRow.ModelRow, commentsPropertyColumn, String.Format("{0} (MAPPED)", RepresentationMap.RepresentationIdentifier))
-                                End If
-                                Exit For
-                            End If
-                        Next
-
-                    End If
-                Next
-            End If
-        Next
-
-        If Not bCanResume Then modelView.Model.ResumeEvents()
+                        End If
+                    Next
+                End If
+            Next
+        Finally
+            If Not bCanResume Then modelView.Model.ResumeEvents()
+        End Try
 
 
     End Sub

@@ -84,82 +84,84 @@ Public Class toolAnonymizer
             isRoot = False
         End If
 
-        table = modelView.Model.Tables(StringTable.GetString(7494))
-        For Each row As Row In table.Rows
-            SetAlias(row, StringTable.GetString(7518), engine, modelView.Model)
-            SetAlias(row, StringTable.GetString(7572), engine, modelView.Model)
-            SetAlias(row, StringTable.GetString(7640), engine, modelView.Model)
-            SetAlias(row, StringTable.GetString(7690), engine, modelView.Model)
-            SetAlias(row, StringTable.GetString(7756), engine, modelView.Model)
-            SetAlias(row, StringTable.GetString(7832), engine, modelView.Model)
-        Next
+        Try
+            table = modelView.Model.Tables(StringTable.GetString(7494))
+            For Each row As Row In table.Rows
+                SetAlias(row, StringTable.GetString(7518), engine, modelView.Model)
+                SetAlias(row, StringTable.GetString(7572), engine, modelView.Model)
+                SetAlias(row, StringTable.GetString(7640), engine, modelView.Model)
+                SetAlias(row, StringTable.GetString(7690), engine, modelView.Model)
+                SetAlias(row, StringTable.GetString(7756), engine, modelView.Model)
+                SetAlias(row, StringTable.GetString(7832), engine, modelView.Model)
+            Next
 
-        table = modelView.Model.Tables(StringTable.GetString(7912))
-        For Each row As Row In table.Rows
-            SetAlias(row, StringTable.GetString(7944), engine, modelView.Model)
-            SetAlias(row, StringTable.GetString(8006), engine, modelView.Model)
-            SetAlias(row, StringTable.GetString(8060), engine, modelView.Model)
-        Next
+            table = modelView.Model.Tables(StringTable.GetString(7912))
+            For Each row As Row In table.Rows
+                SetAlias(row, StringTable.GetString(7944), engine, modelView.Model)
+                SetAlias(row, StringTable.GetString(8006), engine, modelView.Model)
+                SetAlias(row, StringTable.GetString(8060), engine, modelView.Model)
+            Next
 
-        table = modelView.Model.Tables(StringTable.GetString(8112))
-        For Each row As Row In table.Rows
-            SetAlias(row, StringTable.GetString(8156), engine, modelView.Model)
-            SetAlias(row, StringTable.GetString(8230), engine, modelView.Model)
-            SetAlias(row, StringTable.GetString(8284), engine, modelView.Model)
-        Next
+            table = modelView.Model.Tables(StringTable.GetString(8112))
+            For Each row As Row In table.Rows
+                SetAlias(row, StringTable.GetString(8156), engine, modelView.Model)
+                SetAlias(row, StringTable.GetString(8230), engine, modelView.Model)
+                SetAlias(row, StringTable.GetString(8284), engine, modelView.Model)
+            Next
 
-        table = modelView.Model.Tables(StringTable.GetString(8352))
-        For Each row As Row In table.Rows
-            SetAlias(row, StringTable.GetString(8394), engine, modelView.Model)
-            SetAlias(row, StringTable.GetString(8452), engine, modelView.Model)
-            SetAlias(row, StringTable.GetString(8534), engine, modelView.Model)
-        Next
+            table = modelView.Model.Tables(StringTable.GetString(8352))
+            For Each row As Row In table.Rows
+                SetAlias(row, StringTable.GetString(8394), engine, modelView.Model)
+                SetAlias(row, StringTable.GetString(8452), engine, modelView.Model)
+                SetAlias(row, StringTable.GetString(8534), engine, modelView.Model)
+            Next
 
-        table = modelView.Model.Tables(StringTable.GetString(8620))
-        For Each row As Row In table.Rows
-            SetUserNameAlias(row, StringTable.GetString(8666), engine, modelView.Model)
-            SetAlias(row, StringTable.GetString(8716), engine, modelView.Model)
-            SetAlias(row, StringTable.GetString(8774), engine, modelView.Model)
-            SetAlias(row, StringTable.GetString(8846), engine, modelView.Model)
-            AnonStringList(row, StringTable.GetString(8926), engine, modelView.Model)
-            SetAlias(row, StringTable.GetString(8998), engine, modelView.Model)
-            SetAlias(row, StringTable.GetString(9064), engine, modelView.Model)
-            SetAlias(row, StringTable.GetString(9120), engine, modelView.Model)
-            SetAlias(row, StringTable.GetString(9180), engine, modelView.Model)
-            SetAlias(row, StringTable.GetString(9248), engine, modelView.Model)
-        Next
+            table = modelView.Model.Tables(StringTable.GetString(8620))
+            For Each row As Row In table.Rows
+                SetUserNameAlias(row, StringTable.GetString(8666), engine, modelView.Model)
+                SetAlias(row, StringTable.GetString(8716), engine, modelView.Model)
+                SetAlias(row, StringTable.GetString(8774), engine, modelView.Model)
+                SetAlias(row, StringTable.GetString(8846), engine, modelView.Model)
+                AnonStringList(row, StringTable.GetString(8926), engine, modelView.Model)
+                SetAlias(row, StringTable.GetString(8998), engine, modelView.Model)
+                SetAlias(row, StringTable.GetString(9064), engine, modelView.Model)
+                SetAlias(row, StringTable.GetString(9120), engine, modelView.Model)
+                SetAlias(row, StringTable.GetString(9180), engine, modelView.Model)
+                SetAlias(row, StringTable.GetString(9248), engine, modelView.Model)
+            Next
 
-        table = modelView.Model.Tables(StringTable.GetString(9310))
-        For Each row As Row In table.Rows
-            ' The first three columns repeat those of the previous table.
-            SetUserNameAlias(row, StringTable.GetString(8666), engine, modelView.Model)
-            SetAlias(row, StringTable.GetString(8716), engine, modelView.Model)
-            SetAlias(row, StringTable.GetString(8774), engine, modelView.Model)
-            AnonStringList(row, StringTable.GetString(9358), engine, modelView.Model)
-            AnonStringList(row, StringTable.GetString(9440), engine, modelView.Model)
-            SetAlias(row, StringTable.GetString(9522), engine, modelView.Model)
-            AnonStringList(row, StringTable.GetString(9594), engine, modelView.Model)
-            SetAlias(row, StringTable.GetString(9690), engine, modelView.Model)
-            AnonStringList(row, StringTable.GetString(9768), engine, modelView.Model)
-        Next
+            table = modelView.Model.Tables(StringTable.GetString(9310))
+            For Each row As Row In table.Rows
+                ' The first three columns repeat those of the previous table.
+                SetUserNameAlias(row, StringTable.GetString(8666), engine, modelView.Model)
+                SetAlias(row, StringTable.GetString(8716), engine, modelView.Model)
+                SetAlias(row, StringTable.GetString(8774), engine, modelView.Model)
+                AnonStringList(row, StringTable.GetString(9358), engine, modelView.Model)
+                AnonStringList(row, StringTable.GetString(9440), engine, modelView.Model)
+                SetAlias(row, StringTable.GetString(9522), engine, modelView.Model)
+                AnonStringList(row, StringTable.GetString(9594), engine, modelView.Model)
+                SetAlias(row, StringTable.GetString(9690), engine, modelView.Model)
+                AnonStringList(row, StringTable.GetString(9768), engine, modelView.Model)
+            Next
 
-        table = modelView.Model.Tables(StringTable.GetString(9842))
-        For Each row As Row In table.Rows
-            ' This column gets a fixed value instead of a random alias.
-            SetStringValue(row, StringTable.GetString(9880), StringTable.GetString(9928), engine, modelView.Model)
-            SetAlias(row, StringTable.GetString(9954), engine, modelView.Model)
-            SetAlias(row, StringTable.GetString(10024), engine, modelView.Model)
-        Next
-
-        ' Closes the scope opened above, so all cell commands from this run undo as one step.
-        If isRoot Then
-            engine.EndUndoScope()
-        End If
+            table = modelView.Model.Tables(StringTable.GetString(9842))
+            For Each row As Row In table.Rows
+                ' This column gets a fixed value instead of a random alias.
+                SetStringValue(row, StringTable.GetString(9880), StringTable.GetString(9928), engine, modelView.Model)
+                SetAlias(row, StringTable.GetString(9954), engine, modelView.Model)
+                SetAlias(row, StringTable.GetString(10024), engine, modelView.Model)
+            Next
+        Finally
+            ' Closes the scope opened above, so all cell commands from this run undo as one step.
+            If isRoot Then
+                engine.EndUndoScope()
+            End If
+        End Try
     End Sub
 
     Public ReadOnly Property ModelChanged As Boolean Implements ITemplateModule2.ModelChanged
         Get
-            Return False
+            Return _MadeChanges
         End Get
     End Property
     Public ReadOnly Property ModelViewChanged As Boolean Implements ITemplateModule2.ModelViewChanged

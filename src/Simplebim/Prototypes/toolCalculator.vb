@@ -217,6 +217,7 @@ Public Class toolCalculator
                 ReportWarning("Error calculating values for row " + row.Key.ToString())
             End Try
         Next row
+        calc.Dispose()
 
         Exit Sub
 
