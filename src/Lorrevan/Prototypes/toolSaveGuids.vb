@@ -165,7 +165,7 @@ Public Class toolSaveGuids
       ' Rows whose identifier value cannot be read as a string are skipped and not counted. The
       ' reported count can therefore be lower than rowSelectionCount.
       If rowView.ModelRow.Table.TryGetColumn(guidId, column) Then
-        If DirectCast(rowView.ModelRow, DataModel.Row).Helper.TryGetString(column, StringValue) Then
+        If rowView.ModelRow.Helper.TryGetString(column, StringValue) Then
           ' Newlines go only between values, with no header and no trailing newline. For example,
           ' three GUIDs are separated by two line breaks.
           If fileContents.Length <> 0 Then

@@ -33,7 +33,7 @@ Public Class IfcElementAssembly
                 Dim model As Ifc4Base = Factory.GetWrapper(referencedRow)
                 ' Rows whose wrapper is not an IfcObjectDefinition are skipped, so the result can
                 ' be shorter than the referenced row list.
-                If TypeOf (model) Is IfcObjectDefinition Then
+                If TypeOf model Is IfcObjectDefinition Then
                     Me._ObjectDefinitions.Add(DirectCast(model, IfcObjectDefinition))
                 End If
             Next

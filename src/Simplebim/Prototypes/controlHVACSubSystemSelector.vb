@@ -52,7 +52,7 @@ Public Class controlHVACSubSystemSelector
         If Not tableSpaces Is Nothing Then
             ' An empty space table stops processing with a message. A missing table does not.
             If tableSpaces.Rows.Count <= 0 Then
-                Messages.ShowInfo("No objects in the current view. Unable to process Due", "HVAC Subsystem Selector", CType(Broker.Frame, Form))
+                Messages.ShowInfo("No objects in the current view. Unable to process Due", "HVAC Subsystem Selector", Broker.Frame)
                 Exit Sub
             End If
         End If

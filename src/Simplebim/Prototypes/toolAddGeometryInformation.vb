@@ -105,7 +105,7 @@ Public Class toolAddGeometryInformation
         ' The label is upper-cased before "CRS." is removed, so the prefix is stripped in any
         ' case: "crs.Profile_Name" gives the key "PROFILE_NAME". Every occurrence is removed, not
         ' only a leading one.
-        Dim propertyKey = $"{p_Label.ToUpper.Replace("CRS.", "")}"
+        Dim propertyKey = p_Label.ToUpper.Replace("CRS.", "")
 
         If p_table.TryGetColumn(propertyKey, column) Then Return DirectCast(column, DataModel.Columns.StringColumn)
 
@@ -136,7 +136,7 @@ Public Class toolAddGeometryInformation
 
         Dim Column As DataModel.ColumnBase = Nothing
         Dim columnView As ColumnView = Nothing
-        Dim propertyKey = $"{p_Label.ToUpper.Replace("CRS.", "")}"
+        Dim propertyKey = p_Label.ToUpper.Replace("CRS.", "")
 
         ' The ColumnBase is converted implicitly to MeasureValueColumn. An existing column with
         ' this key that is not a measure column makes the conversion throw.
@@ -163,7 +163,7 @@ Public Class toolAddGeometryInformation
 
         Dim Column As DataModel.ColumnBase = Nothing
         Dim ColumnView As DataModelView.ColumnView = Nothing
-        Dim propertyKey = $"{p_Label.ToUpper.Replace("CRS.", "")}"
+        Dim propertyKey = p_Label.ToUpper.Replace("CRS.", "")
 
         If p_table.TryGetColumn(propertyKey, Column) Then Return Column
 
@@ -628,7 +628,7 @@ Public Class toolAddGeometryInformation
         ' Events are suspended only if they were not already suspended, and only the suspension
         ' made here is resumed at the end. An outer caller's suspension is therefore left in
         ' place.
-        Dim bCanResume = CType(modelView.Model, DataModel.Model).IsSuspendedEvents
+        Dim bCanResume = modelView.Model.IsSuspendedEvents
         If Not bCanResume Then modelView.Model.SuspendEvents(True)
 
         ' Declared outside the loops and set for each item examined. When the item loop exits
@@ -689,7 +689,7 @@ Public Class toolAddGeometryInformation
                                     If TypeOf geometryItem Is Libraries.IFC4.Models.Ifc4.IfcExtrudedAreaSolid Then
 
                                         Dim IfcExtrudedAreaSolid = DirectCast(geometryItem, Libraries.IFC4.Models.Ifc4.IfcExtrudedAreaSolid)
-                                        commentsPropertyColumn = GetCommentsProperty(Table, $"OUTER_PROFILE_NAME", modelView)
+                                        commentsPropertyColumn = GetCommentsProperty(Table, "OUTER_PROFILE_NAME", modelView)
                                         ' OUTER_PROFILE_NAME is set even when the profile turns out to
                                         ' be unrecognised. In that case addedLabelProperty stays
                                         ' False, no identifier is written, and a later representation
@@ -707,7 +707,7 @@ Public Class toolAddGeometryInformation
                                             addedLabelProperty = AddProfileInformationToRow(moRow.ModelRow, clsProfileIfcRepresentationMaps, modelView)
                                         End If
 
-                                        commentsPropertyColumn = GetCommentsProperty(Table, $"OUTER_PROFILE_NAME", modelView)
+                                        commentsPropertyColumn = GetCommentsProperty(Table, "OUTER_PROFILE_NAME", modelView)
                                         ' A clipping result always counts as labelled. Without a
                                         ' usable profile it is marked "_WITHOUT_PROFILE", so the
                                         ' representation identifier is still recorded.
@@ -721,14 +721,14 @@ Public Class toolAddGeometryInformation
 
                                     ElseIf TypeOf geometryItem Is Libraries.IFC4.Models.Ifc4.IfcFacetedBrepWithVoids Then
 
-                                        commentsPropertyColumn = GetCommentsProperty(Table, $"OUTER_PROFILE_NAME", modelView)
+                                        commentsPropertyColumn = GetCommentsProperty(Table, "OUTER_PROFILE_NAME", modelView)
                                         RemoveOrSetCellValue(moRow.ModelRow, commentsPropertyColumn, "FACETED_BREP_WITH_VOIDS")
                                         addedLabelProperty = True
                                         Exit For
 
                                     ElseIf TypeOf geometryItem Is Libraries.IFC4.Models.Ifc4.IfcFacetedBrep Then
 
-                                        commentsPropertyColumn = GetCommentsProperty(Table, $"OUTER_PROFILE_NAME", modelView)
+                                        commentsPropertyColumn = GetCommentsProperty(Table, "OUTER_PROFILE_NAME", modelView)
                                         RemoveOrSetCellValue(moRow.ModelRow, commentsPropertyColumn, "FACETED_BREP")
                                         addedLabelProperty = True
                                         Exit For
@@ -741,7 +741,7 @@ Public Class toolAddGeometryInformation
                                 ' label; the outer Exit For stops any later representation from
                                 ' replacing it.
                                 If addedLabelProperty Then
-                                    commentsPropertyColumn = GetCommentsProperty(Table, $"REPRESENTATION_IDENTIFIER", modelView)
+                                    commentsPropertyColumn = GetCommentsProperty(Table, "REPRESENTATION_IDENTIFIER", modelView)
                                     If Not bIsMappedItem Then
                                         RemoveOrSetCellValue(moRow.ModelRow, commentsPropertyColumn, RepresentationMap.RepresentationIdentifier)
                                     Else

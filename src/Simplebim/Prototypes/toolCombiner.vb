@@ -228,7 +228,7 @@ Public Class toolCombiner
         'Find the column view by the names of its identities
         For Each candidate In table.InScopeColumns
 
-            For Each identity In DirectCast(candidate.Identities, ItemIdentityCollection)
+            For Each identity In candidate.Identities
 
                 If identity.Name.ToUpper.Trim = title Then
                     column = candidate
@@ -289,7 +289,7 @@ Public Class toolCombiner
         'Search by the names of the identities of the table views
         For Each candidate In view.InScopeTables
 
-            For Each identity In DirectCast(candidate.Identities, ItemIdentityCollection)
+            For Each identity In candidate.Identities
 
                 If identity.Name.ToUpper.Trim = title Then
                     table = candidate
