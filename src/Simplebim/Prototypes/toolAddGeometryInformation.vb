@@ -82,15 +82,15 @@ Public Class toolAddGeometryInformation
     ''' Called only when the column is missing, so the display name "Add {name} Information" and the
     ''' metadata are set once, at creation.
     ''' </summary>
-    Private Function GetIdentity(p_sIdentitiy As String, p_sName As String, p_cube As DataCube.Cube) As DataCube.Identification.IdentityBase
-        Dim identitytem = p_cube.Identities.Add(p_sIdentitiy, $"Add {p_sName} Information", "Virtual Objects", Libraries.DC.Identities.GetBelritroIdenitificationSource(p_cube))
+    Private Function GetIdentity(p_sIdentity As String, p_sName As String, p_cube As DataCube.Cube) As DataCube.Identification.IdentityBase
+        Dim identity = p_cube.Identities.Add(p_sIdentity, $"Add {p_sName} Information", "Virtual Objects", Libraries.DC.Identities.GetBelritroIdenitificationSource(p_cube))
 
-        With identitytem.Metadata
+        With identity.Metadata
             .SetItem("Description", $"Add {p_sName}")
             .SetItem("Provider", "Belritro/Simplebim")
         End With
 
-        Return identitytem
+        Return identity
     End Function
 
     ''' <summary>
@@ -570,9 +570,9 @@ Public Class toolAddGeometryInformation
     ''' whose SweptArea is returned. For example, Clip(Clip(Extrusion, H1), H2) yields the
     ''' extrusion's profile. Second operands are never examined.
     ''' </summary>
-    Private Function GetProfileDefOfIfcBooleanClippingResult(p_extrudedAreaSolidresult As Libraries.IFC4.Models.Ifc4.IfcBooleanClippingResult, ByRef p_profileDef As Libraries.IFC4.Models.Ifc4.IfcProfileDef) As Boolean
+    Private Function GetProfileDefOfIfcBooleanClippingResult(p_clippingResult As Libraries.IFC4.Models.Ifc4.IfcBooleanClippingResult, ByRef p_profileDef As Libraries.IFC4.Models.Ifc4.IfcProfileDef) As Boolean
 
-        Dim firstOperand = p_extrudedAreaSolidresult.FirstOperand
+        Dim firstOperand = p_clippingResult.FirstOperand
 
         Do While firstOperand IsNot Nothing
 
@@ -619,7 +619,7 @@ Public Class toolAddGeometryInformation
     End Function
 
     Public Sub Apply(modelView As DataModelView.ModelView) Implements ITemplateModule2.Apply
-        Dim clsProfileIfcRepresentationMaps As Libraries.IFC4.Models.Ifc4.IfcProfileDef = Nothing
+        Dim clippingProfileDef As Libraries.IFC4.Models.Ifc4.IfcProfileDef = Nothing
 
         ' Only tables classified under the IFC Products hierarchy are processed. Each of their
         ' rows is treated as an IfcProduct below.
@@ -628,37 +628,37 @@ Public Class toolAddGeometryInformation
         ' Events are suspended only if they were not already suspended, and only the suspension
         ' made here is resumed at the end. An outer caller's suspension is therefore left in
         ' place.
-        Dim bCanResume = modelView.Model.IsSuspendedEvents
-        If Not bCanResume Then modelView.Model.SuspendEvents(True)
+        Dim bWasSuspended = modelView.Model.IsSuspendedEvents
+        If Not bWasSuspended Then modelView.Model.SuspendEvents(True)
 
         ' Declared outside the loops and set for each item examined. When the item loop exits
         ' early, it describes the item that produced the label.
         Dim bIsMappedItem As Boolean
 
         Try
-            For Each row In modelView.InScopeTables
+            For Each tableView In modelView.InScopeTables
 
-                Dim Table As DataModel.Table = row.ModelTable
+                Dim Table As DataModel.Table = tableView.ModelTable
 
                 If Table.Classifications.Contains(InheritanceHierarchyKey) Then
-                    For Each moRow In row.InScopeRows
+                    For Each rowView In tableView.InScopeRows
                         ' Reset per row. Once True, the rest of this row's representations are
                         ' skipped.
                         Dim addedLabelProperty As Boolean = False
-                        Dim IfcProduct = DirectCast(Libraries.IFC4.Models.Ifc4.Factory.GetWrapper(moRow.ModelRow), Libraries.IFC4.Models.Ifc4.IfcProduct)
+                        Dim IfcProduct = DirectCast(Libraries.IFC4.Models.Ifc4.Factory.GetWrapper(rowView.ModelRow), Libraries.IFC4.Models.Ifc4.IfcProduct)
                         If IfcProduct.Representation IsNot Nothing Then
                             Dim commentsPropertyColumn As DataModel.Columns.StringColumn = Nothing
                             ' Representations are taken in model order, and only the first one that
                             ' produces a label gets its identifier recorded.
-                            For Each RepresentationMap In IfcProduct.Representation.Representations
-                                For Each RepresentationMapItem In RepresentationMap.Items
+                            For Each Representation In IfcProduct.Representation.Representations
+                                For Each RepresentationItem In Representation.Items
                                     Dim geometryItem As Libraries.IFC4.Models.Ifc4.IfcRepresentationItem = Nothing
 
-                                    If TypeOf RepresentationMapItem Is Libraries.IFC4.Models.Ifc4.IfcMappedItem Then
+                                    If TypeOf RepresentationItem Is Libraries.IFC4.Models.Ifc4.IfcMappedItem Then
 
                                         bIsMappedItem = True
 
-                                        Dim revMappedItem = DirectCast(RepresentationMapItem, Libraries.IFC4.Models.Ifc4.IfcMappedItem)
+                                        Dim revMappedItem = DirectCast(RepresentationItem, Libraries.IFC4.Models.Ifc4.IfcMappedItem)
 
                                         Dim revRepresentationMap = revMappedItem.MappingSource
 
@@ -671,15 +671,15 @@ Public Class toolAddGeometryInformation
                                                 ' kept; earlier items in the same mapping source are
                                                 ' never classified. An empty or missing mapping leaves
                                                 ' geometryItem as Nothing, and the item is skipped.
-                                                For Each irevIfcProduct In revRepresentation.Items
-                                                    geometryItem = irevIfcProduct
+                                                For Each mappedRepresentationItem In revRepresentation.Items
+                                                    geometryItem = mappedRepresentationItem
                                                 Next
                                             End If
 
                                         End If
                                     Else
                                         bIsMappedItem = False
-                                        geometryItem = RepresentationMapItem
+                                        geometryItem = RepresentationItem
                                     End If
 
                                     If geometryItem Is Nothing Then Continue For
@@ -694,17 +694,17 @@ Public Class toolAddGeometryInformation
                                         ' be unrecognised. In that case addedLabelProperty stays
                                         ' False, no identifier is written, and a later representation
                                         ' may overwrite this value.
-                                        RemoveOrSetCellValue(moRow.ModelRow, commentsPropertyColumn, "EXTRUDED_AREA_SOLID")
-                                        addedLabelProperty = AddProfileInformationToRow(moRow.ModelRow, IfcExtrudedAreaSolid.SweptArea, modelView)
+                                        RemoveOrSetCellValue(rowView.ModelRow, commentsPropertyColumn, "EXTRUDED_AREA_SOLID")
+                                        addedLabelProperty = AddProfileInformationToRow(rowView.ModelRow, IfcExtrudedAreaSolid.SweptArea, modelView)
                                         Exit For
 
                                     ElseIf TypeOf geometryItem Is Libraries.IFC4.Models.Ifc4.IfcBooleanClippingResult Then
 
-                                        ' clsProfileIfcRepresentationMaps is shared by all rows and
-                                        ' keeps the previous row's profile when no profile is found.
-                                        ' It is only read when the call returns True.
-                                        If GetProfileDefOfIfcBooleanClippingResult(DirectCast(geometryItem, Libraries.IFC4.Models.Ifc4.IfcBooleanClippingResult), clsProfileIfcRepresentationMaps) Then
-                                            addedLabelProperty = AddProfileInformationToRow(moRow.ModelRow, clsProfileIfcRepresentationMaps, modelView)
+                                        ' clippingProfileDef is shared by all rows and keeps the
+                                        ' previous row's profile when no profile is found. It is only
+                                        ' read when the call returns True.
+                                        If GetProfileDefOfIfcBooleanClippingResult(DirectCast(geometryItem, Libraries.IFC4.Models.Ifc4.IfcBooleanClippingResult), clippingProfileDef) Then
+                                            addedLabelProperty = AddProfileInformationToRow(rowView.ModelRow, clippingProfileDef, modelView)
                                         End If
 
                                         commentsPropertyColumn = GetCommentsProperty(Table, "OUTER_PROFILE_NAME", modelView)
@@ -712,24 +712,24 @@ Public Class toolAddGeometryInformation
                                         ' usable profile it is marked "_WITHOUT_PROFILE", so the
                                         ' representation identifier is still recorded.
                                         If Not addedLabelProperty Then
-                                            RemoveOrSetCellValue(moRow.ModelRow, commentsPropertyColumn, "BOOLEAN_CLIPPING_RESULT_WITHOUT_PROFILE")
+                                            RemoveOrSetCellValue(rowView.ModelRow, commentsPropertyColumn, "BOOLEAN_CLIPPING_RESULT_WITHOUT_PROFILE")
                                             addedLabelProperty = True
                                         Else
-                                            RemoveOrSetCellValue(moRow.ModelRow, commentsPropertyColumn, "BOOLEAN_CLIPPING_RESULT")
+                                            RemoveOrSetCellValue(rowView.ModelRow, commentsPropertyColumn, "BOOLEAN_CLIPPING_RESULT")
                                         End If
                                         Exit For
 
                                     ElseIf TypeOf geometryItem Is Libraries.IFC4.Models.Ifc4.IfcFacetedBrepWithVoids Then
 
                                         commentsPropertyColumn = GetCommentsProperty(Table, "OUTER_PROFILE_NAME", modelView)
-                                        RemoveOrSetCellValue(moRow.ModelRow, commentsPropertyColumn, "FACETED_BREP_WITH_VOIDS")
+                                        RemoveOrSetCellValue(rowView.ModelRow, commentsPropertyColumn, "FACETED_BREP_WITH_VOIDS")
                                         addedLabelProperty = True
                                         Exit For
 
                                     ElseIf TypeOf geometryItem Is Libraries.IFC4.Models.Ifc4.IfcFacetedBrep Then
 
                                         commentsPropertyColumn = GetCommentsProperty(Table, "OUTER_PROFILE_NAME", modelView)
-                                        RemoveOrSetCellValue(moRow.ModelRow, commentsPropertyColumn, "FACETED_BREP")
+                                        RemoveOrSetCellValue(rowView.ModelRow, commentsPropertyColumn, "FACETED_BREP")
                                         addedLabelProperty = True
                                         Exit For
 
@@ -743,12 +743,12 @@ Public Class toolAddGeometryInformation
                                 If addedLabelProperty Then
                                     commentsPropertyColumn = GetCommentsProperty(Table, "REPRESENTATION_IDENTIFIER", modelView)
                                     If Not bIsMappedItem Then
-                                        RemoveOrSetCellValue(moRow.ModelRow, commentsPropertyColumn, RepresentationMap.RepresentationIdentifier)
+                                        RemoveOrSetCellValue(rowView.ModelRow, commentsPropertyColumn, Representation.RepresentationIdentifier)
                                     Else
                                         ' Mapped geometry is marked by suffix: an identifier of "Body"
                                         ' is stored as "Body (MAPPED)". A null identifier gives "
                                         ' (MAPPED)", which is stored rather than removed.
-                                        RemoveOrSetCellValue(moRow.ModelRow, commentsPropertyColumn, String.Format("{0} (MAPPED)", RepresentationMap.RepresentationIdentifier))
+                                        RemoveOrSetCellValue(rowView.ModelRow, commentsPropertyColumn, String.Format("{0} (MAPPED)", Representation.RepresentationIdentifier))
                                     End If
                                     Exit For
                                 End If
@@ -759,7 +759,7 @@ Public Class toolAddGeometryInformation
                 End If
             Next
         Finally
-            If Not bCanResume Then modelView.Model.ResumeEvents()
+            If Not bWasSuspended Then modelView.Model.ResumeEvents()
         End Try
 
 
