@@ -72,28 +72,28 @@ Public Class toolAddAppearanceInformation
   ''' </summary>
   Public Sub Apply(ByVal modelView As Belritro.Simplebim.Developer.Core.DataCube.DataModelView.ModelView) Implements DataCube.Layers.ITemplateModule2.Apply
     Dim columnAppearance As DataModel.ColumnBase = Nothing
-    Dim columnRed As DataModel.ColumnBase = Nothing
+    Dim columnOpacity As DataModel.ColumnBase = Nothing
     Dim inScopeColumn As DataModelView.ColumnView = Nothing
     Dim colorBase As System.Nullable(Of System.Drawing.Color) = Nothing
     Dim transparencyBase As System.Nullable(Of Transparency) = Nothing
-    Dim encapsulateModelException As Boolean
+    Dim eventsWereSuspended As Boolean
 
     ' Events are suspended only when the caller has not already done so; if the caller did, the
     ' caller stays responsible for resuming them, so this method never resumes events it did not
     ' suspend.
     If (modelView.Model.IsSuspendedEvents = False) Then
-      encapsulateModelException = False
+      eventsWereSuspended = False
       modelView.Model.SuspendEvents(True)
     Else
-      encapsulateModelException = True
+      eventsWereSuspended = True
     End If
 
     Try
       Dim identityAppearance As IdentityBase = modelView.Cube.Identities.Add("FabricationItem", "Appearance", "Appearance Color", DC.Identities.GetBelritroIdenitificationSource(modelView.Cube))
       identityAppearance.Metadata.SetItem("CimFMAppGreen")
 
-      Dim identityRed As IdentityBase = modelView.Cube.Identities.Add("FabricationItem", "AppearanceRed", "Appearance Red", DC.Identities.GetBelritroIdenitificationSource(modelView.Cube))
-      identityRed.Metadata.SetItem("CimFMAppGreen")
+      Dim identityOpacity As IdentityBase = modelView.Cube.Identities.Add("FabricationItem", "AppearanceRed", "Appearance Red", DC.Identities.GetBelritroIdenitificationSource(modelView.Cube))
+      identityOpacity.Metadata.SetItem("CimFMAppGreen")
 
       For Each table As DataModelView.TableView In modelView.InScopeTables
 
@@ -112,16 +112,16 @@ Public Class toolAddAppearanceInformation
           columnAppearance.Classifications.Add(DC.Classifications.GetClassification("Operation", modelTable.Cube)) 'adding classificaiton to column
         End If
 
-        If Not modelTable.TryGetColumn(identityRed, columnRed) Then
-          ' This column receives the opacity percentage, not a red component.
-          columnRed = modelTable.Columns.Add(identityRed, DataModel.Columns.ColumnType.Numeric) 'Adds Column If Not Exists
+        If Not modelTable.TryGetColumn(identityOpacity, columnOpacity) Then
+          ' The identity is named AppearanceRed, but its column receives the opacity percentage.
+          columnOpacity = modelTable.Columns.Add(identityOpacity, DataModel.Columns.ColumnType.Numeric) 'Adds Column If Not Exists
 
-          If modelView.TryGetInScopeColumn(columnRed.Key, inScopeColumn) Then
+          If modelView.TryGetInScopeColumn(columnOpacity.Key, inScopeColumn) Then
             Belritro.Simplebim.Editor.Core.Common.IncludeExcludeEngine.IncludeColumnView(inScopeColumn)
           End If
 
           'Start Adding Classification----
-          columnRed.Classifications.Add(DC.Classifications.GetClassification("Operation", modelTable.Cube)) 'adding classificaiton to column
+          columnOpacity.Classifications.Add(DC.Classifications.GetClassification("Operation", modelTable.Cube)) 'adding classificaiton to column
           'End Adding Classification----
         End If
 
@@ -186,10 +186,10 @@ Public Class toolAddAppearanceInformation
           If transparencyBase.HasValue Then
             ' The opacity percentage is the inverse of transparency. For example, a transparency
             ' whose Value is 0.25 gives 100 - 25 = 75. CInt rounds halves to even.
-            modelRow.Cells.Add(columnRed.Key, 100 - CInt(transparencyBase.Value.Value * 100))
+            modelRow.Cells.Add(columnOpacity.Key, 100 - CInt(transparencyBase.Value.Value * 100))
           Else
             ' Mixed or missing transparency clears the opacity cell for the same reason.
-            modelRow.Cells.Remove(columnRed.Key)
+            modelRow.Cells.Remove(columnOpacity.Key)
           End If
         Next
         'End Adding Color Information----
@@ -199,14 +199,14 @@ Public Class toolAddAppearanceInformation
 
       ' Resume events before rethrowing, so that a failure does not leave the model with events
       ' suspended by this call.
-      If encapsulateModelException = False Then
+      If eventsWereSuspended = False Then
         modelView.Model.ResumeEvents()
       End If
       Throw ex
     End Try
 
     ' Same rule on success: resume only if this call did the suspending.
-    If (encapsulateModelException = False) Then
+    If (eventsWereSuspended = False) Then
       modelView.Model.ResumeEvents()
     End If
 
