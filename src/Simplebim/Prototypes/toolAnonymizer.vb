@@ -187,7 +187,7 @@ Public Class toolAnonymizer
 
     ' Set the given value on the specified column.
     Private Sub SetStringValue(row As Row, colname As String, newname As String, engine As CommandEngine, model As Model)
-        Dim col As ColumnBase = Nothing, Domain As String = Nothing
+        Dim col As ColumnBase = Nothing, currentValue As String = Nothing
 
         ' A table without this column is skipped silently, so the same column list can be applied
         ' to tables that lack some of the columns.
@@ -201,9 +201,9 @@ Public Class toolAnonymizer
         End If
 
         ' Only single-valued cells that already hold a string are overwritten. The value read into
-        ' Domain is not used; the call only tests that a string is present, so cells without one
-        ' stay untouched.
-        If col.AggregationType <> AggregationType.[Single] OrElse Not row.Helper.TryGetString(col, Domain) Then
+        ' currentValue is not used; the call only tests that a string is present, so cells without
+        ' one stay untouched.
+        If col.AggregationType <> AggregationType.[Single] OrElse Not row.Helper.TryGetString(col, currentValue) Then
             Return
         End If
 
@@ -216,7 +216,7 @@ Public Class toolAnonymizer
     End Sub
 
     Private Sub AnonStringList(row As Row, colname As String, engine As CommandEngine, model As Model)
-        Dim col As ColumnBase = Nothing, Domain As StringValueList = Nothing
+        Dim col As ColumnBase = Nothing, currentValues As StringValueList = Nothing
 
         If Not row.Table.TryGetColumn(colname, col) Then
             Return
@@ -225,14 +225,14 @@ Public Class toolAnonymizer
         ' Only list-valued string cells that already hold a list are handled. The new list has the
         ' same number of items as the old one, e.g. three names become three random aliases, and
         ' an empty list is replaced by an empty list.
-        If Not (col.ColumnType = ColumnType.String AndAlso col.AggregationType = AggregationType.List AndAlso row.Helper.TryGetStringValueList(col, Domain)) Then
+        If Not (col.ColumnType = ColumnType.String AndAlso col.AggregationType = AggregationType.List AndAlso row.Helper.TryGetStringValueList(col, currentValues)) Then
             Return
         End If
 
         Dim AnonValues As New StringValueList
 
         ' The old items are only counted; none of their text is carried over.
-        For Each s As String In Domain.Items
+        For Each s As String In currentValues.Items
             AnonValues.AddItem(GetAnonAlias(_rng, 10))
         Next
 
