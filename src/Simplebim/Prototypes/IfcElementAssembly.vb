@@ -30,11 +30,11 @@ Public Class IfcElementAssembly
             Dim referencedRows As List(Of Row) = GetReferencedRowList("")
             For Each referencedRow As Row In referencedRows
 
-                Dim model As Ifc4Base = Factory.GetWrapper(referencedRow)
+                Dim wrapper As Ifc4Base = Factory.GetWrapper(referencedRow)
                 ' Rows whose wrapper is not an IfcObjectDefinition are skipped, so the result can
                 ' be shorter than the referenced row list.
-                If TypeOf model Is IfcObjectDefinition Then
-                    Me._ObjectDefinitions.Add(DirectCast(model, IfcObjectDefinition))
+                If TypeOf wrapper Is IfcObjectDefinition Then
+                    Me._ObjectDefinitions.Add(DirectCast(wrapper, IfcObjectDefinition))
                 End If
             Next
         End If

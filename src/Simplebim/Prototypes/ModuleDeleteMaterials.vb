@@ -172,7 +172,7 @@ Public Class toolGroupMerge : Implements Layers.ITemplateModule2, IWithModuleCon
     End Property
     Public Sub Apply(modelView As DataCube.DataModelView.ModelView) Implements Layers.ITemplateModule2.Apply
 
-        Dim groupA As DataCube.DataModelView.RowViewGroup = Nothing
+        Dim viewGroup As DataCube.DataModelView.RowViewGroup = Nothing
 
         Dim criteriumClassificationName As String = String.Empty
         Dim groupName As String = String.Empty
@@ -200,24 +200,24 @@ Public Class toolGroupMerge : Implements Layers.ITemplateModule2, IWithModuleCon
         'ophalen welke groepen samengevoegd worden
         Dim rowViewGroups As New List(Of DataCube.DataModelView.RowViewGroup)
         For Each group As DataCube.DataModel.RowGroupBase In modelView.Model.Groups.GetGroupsByClassification(criteriumGroupClassificationObject, True)
-            ' Groups outside the view's scope are skipped. TryGetGroup also fills groupA with the
+            ' Groups outside the view's scope are skipped. TryGetGroup also fills viewGroup with the
             ' view group used below.
-            If modelView.InScopeGroups.TryGetGroup(group, groupA) = False Then Continue For
+            If modelView.InScopeGroups.TryGetGroup(group, viewGroup) = False Then Continue For
             ' With Option Compare Text this Like test is case-insensitive, and criteriumName is a
             ' pattern: * matches any run of characters, ? a single one, # a digit.
-            If Not groupA.Name Like criteriumName Then Continue For
+            If Not viewGroup.Name Like criteriumName Then Continue For
             ' The first matching group fixes the classification. Every later match must be that
             ' same classification object, compared by reference, or the loop stops and marks the
             ' set as mixed.
             If criteriumGroupClassification IsNot Nothing Then
                 If criteriumGroupClassification Is group.Classification Then
-                    rowViewGroups.Add(groupA)
+                    rowViewGroups.Add(viewGroup)
                 Else
                     isMixedClassification = True
                     Exit For
                 End If
             Else
-                rowViewGroups.Add(groupA)
+                rowViewGroups.Add(viewGroup)
                 criteriumGroupClassification = group.Classification
             End If
         Next
@@ -226,9 +226,9 @@ Public Class toolGroupMerge : Implements Layers.ITemplateModule2, IWithModuleCon
         If criteriumGroupClassification Is Nothing Then criteriumGroupClassification = modelView.Cube.Classifications.Item(StringTable.GetString(17110))
         ' Add is asked for a Manual group. CType throws InvalidCastException if the returned
         ' object is not a ManualRowGroup.
-        Dim group0 As DataCube.DataModel.ManualRowGroup = CType(modelView.Model.Groups.Add(groupName, DataCube.DataModel.RowGroupType.Manual, criteriumGroupClassification), DataCube.DataModel.ManualRowGroup)
-        Dim groupA2 As DataCube.DataModelView.RowViewGroup = modelView.InScopeGroups.Add(group0)
-        modelView.FilteredInGroups.Add(groupA2)
+        Dim newGroup As DataCube.DataModel.ManualRowGroup = CType(modelView.Model.Groups.Add(groupName, DataCube.DataModel.RowGroupType.Manual, criteriumGroupClassification), DataCube.DataModel.ManualRowGroup)
+        Dim newViewGroup As DataCube.DataModelView.RowViewGroup = modelView.InScopeGroups.Add(newGroup)
+        modelView.FilteredInGroups.Add(newViewGroup)
 
         ' Rows are only moved, and source groups only disposed, when every matched group shares
         ' one classification. The new group has already been created above at this point.
@@ -239,7 +239,7 @@ Public Class toolGroupMerge : Implements Layers.ITemplateModule2, IWithModuleCon
         For Each rowViewGroup As DataCube.DataModelView.RowViewGroup In rowViewGroups
             ' All rows are copied into the new group in this pass before any source group is
             ' disposed in the next, so every read happens while all sources still exist.
-            group0.AddRows(rowViewGroup.LocalInScopeRows.GetModelRows)
+            newGroup.AddRows(rowViewGroup.LocalInScopeRows.GetModelRows)
         Next
 
         ' Step 6
