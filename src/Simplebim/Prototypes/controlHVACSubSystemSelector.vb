@@ -134,7 +134,7 @@ Public Class controlHVACSubSystemSelector
         'Find objects referenced to the distribution system of the input object
         Dim objLocalRows As Query.RowCollection = Nothing
         Dim distributionSystemRows As Query.RowCollection = Nothing
-        Dim distributionSystemRow, associationLocalRow, idenfierObjectRow, ProductTaggedDesignatorRow As DataModel.Row
+        Dim distributionSystemRow, associationLocalRow, identifierObjectRow, ProductTaggedDesignatorRow As DataModel.Row
         Dim FoundSystemTypeRelationship As Boolean
         Dim FoundAssociationObject As Boolean
         Dim foundProductDesignator As Boolean
@@ -190,20 +190,20 @@ Public Class controlHVACSubSystemSelector
                         Dim ProductTypeRow As DataModel.Row = Nothing
                         If Not associationRow.Helper.TryGetReferencedRow("MEPHasAssignmentsRelationship", associationLocalRow) Then Continue For
 
-                        idenfierObjectRow = Nothing
+                        identifierObjectRow = Nothing
                         ' When the association points back to the system itself, the identifying
                         ' object is its product type. Otherwise it is the associated row.
                         If associationLocalRow = distributionSystemRow Then
                             If associationRow.Helper.TryGetReferencedRow("ProductTypeRelationship", ProductTypeRow) Then
-                                idenfierObjectRow = ProductTypeRow
+                                identifierObjectRow = ProductTypeRow
                             End If
                         Else
-                            idenfierObjectRow = associationLocalRow
+                            identifierObjectRow = associationLocalRow
                         End If
-                        If idenfierObjectRow Is Nothing Then Continue For
+                        If identifierObjectRow Is Nothing Then Continue For
 
                         referenceRows = Nothing
-                        If Not idenfierObjectRow.Helper.TryGetReferencedRows("MEPIdentifiedObjectRelationship", referenceRows) Then Continue For
+                        If Not identifierObjectRow.Helper.TryGetReferencedRows("MEPIdentifiedObjectRelationship", referenceRows) Then Continue For
 
                         For Each joinRow As DataModel.Row In referenceRows
                             ProductTaggedDesignatorRow = Nothing
