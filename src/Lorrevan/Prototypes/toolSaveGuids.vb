@@ -90,7 +90,7 @@ Public Class toolSaveGuids
 
     Dim guidId As Identification.IdentityBase = modelView.Cube.Identities(Identification.BuiltinIdentity.UserDefinedIdentifier)
 
-    Dim modelPlayer2 As SingleModelPlayer = Broker.ModelPlayer
+    Dim modelPlayer As SingleModelPlayer = Broker.ModelPlayer
 
     Dim selectedRowViews As New DataModelView.RowViewCollection
 
@@ -106,16 +106,16 @@ Public Class toolSaveGuids
           Next
         End If
       Next
-    ElseIf modelPlayer2.RowViewSelection.Count > 0 Then
+    ElseIf modelPlayer.RowViewSelection.Count > 0 Then
       ' A row selection takes precedence. The table selection is used only when no single row is
       ' selected.
-      For Each rowview In modelPlayer2.RowViewSelection
+      For Each rowview In modelPlayer.RowViewSelection
         If rowview.ModelRow.HasReferenceGeometry3D AndAlso rowview.Table.ModelTable.Columns.Contains(guidId.Key) Then
           selectedRowViews.Add(rowview)
         End If
       Next
-    ElseIf modelPlayer2.TableViewSelection.Count > 0 Then
-      For Each tView In modelPlayer2.TableViewSelection
+    ElseIf modelPlayer.TableViewSelection.Count > 0 Then
+      For Each tView In modelPlayer.TableViewSelection
         If tView.ModelTable.Columns.Contains(guidId.Key) Then
           ' A selected table contributes all of its in-scope rows, not only the filtered-in ones.
           For Each rowview In tView.InScopeRows

@@ -70,16 +70,16 @@ Public Class toolLoadGuids : Implements Layers.ITemplateModule2, IWithModuleConf
     End Property
 
     Public Sub Apply(modelView As DataModelView.ModelView) Implements Layers.ITemplateModule2.Apply
-        Dim action As Boolean = False
+        Dim configured As Boolean = False
         Dim configFilename As String = Nothing
         Dim configAction As String = Nothing
         ' Either configuration key switches to configured mode, which reads the file name from
         ' configuration and shows no dialog. Without either key, the user picks a file and the
         ' action is always select.
         If Configuration.Contains(My.Resources.ModuleConfiguration_Prototype) OrElse Configuration.Contains(My.Resources.ModuleConfiguration_Guids) Then
-            action = True
+            configured = True
         End If
-        If action Then
+        If configured Then
             If Configuration.TryGetValue(My.Resources.ModuleConfiguration_Filename, configFilename) = False Then
                 Application.ReportError(String.Format(My.Resources.ModuleMessageErrorMissingConfiguration, Name))
                 Return
@@ -94,7 +94,7 @@ Public Class toolLoadGuids : Implements Layers.ITemplateModule2, IWithModuleConf
             configAction = My.Resources.Action_Select
         End If
         Dim result As New DataModelView.RowViewCollection
-        If action = False Then
+        If configured = False Then
             Dim ofd1 As New OpenFileDialog
             With ofd1
                 .Title = My.Resources.ModuleTitleFileBrowserDialog
